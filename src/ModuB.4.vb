@@ -41,21 +41,21 @@ Partial Module ModuB
 
                 Recordsets(4) = OpenRecordset(4, 2, "data", 0, Nothing, 0)
 
-                set_Recordset_Index(4, 0, "Key00")
+                Recordset_Index(4, 0) = "Key00"
 
                 '更新先
                 Seek_Recordset(4, "=", Key, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-                If get_Recordset_NoMatch(4, False) = False Then
+                If Recordset_NoMatch(4, False) = False Then
 
-                    If get_Recordset_Field_Value(4, "I000", False) < 23 Then
+                    If Recordset_Field_Value(4, "I000", False) < 23 Then
                         'S03/03追加
-                        AddLog(0, M000, M001, A011, A012, "更新=" + get_Recordset_Field_Value(4, "I000", False).ToString, 1, "ct設計書.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
+                        AddLog(0, M000, M001, A011, A012, "更新=" + Recordset_Field_Value(4, "I000", False).ToString, 1, "ct設計書.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                         M000 = -1
                         GoTo EXIT_SUB
                     End If
 
-                    If get_Recordset_Field_Value(4, "I000", False) < vbVersion Then
+                    If Recordset_Field_Value(4, "I000", False) < vbVersion Then
 
                         ' Only the exact argument "U" takes this branch, while "M" and "K" match
                         ' on the first letter. The "M" branch makes no backup here.
@@ -100,7 +100,7 @@ Partial Module ModuB
                             ' every step has returned True.
                             Edit_Recordset(4, 0, 0, "")
 
-                            set_Recordset_Field_Value(4, "I000", False, vbVersion)
+                            Recordset_Field_Value(4, "I000", False) = vbVersion
 
                             Update_Recordset(4, 0, 0, "")
 
@@ -185,7 +185,7 @@ EXIT_SUB:
 
             Recordsets(1) = OpenRecordset(1, 1, "S000", 0, Nothing, 0)
 
-            set_Recordset_Index(1, 0, "Key00")
+            Recordset_Index(1, 0) = "Key00"
 
             If MoveFirst_Recordset(1) = False Then
                 ' The link path is read from the first row only, and only on a full run where
@@ -194,9 +194,9 @@ EXIT_SUB:
                     'フル
                     strLINK = SNull(1, "A011")
                 End If
-                Do Until get_Recordset_EOF(1)
+                Do Until Recordset_EOF(1)
 
-                    stringA0 = get_Recordset_Field_Value(1, "A000", False)
+                    stringA0 = Recordset_Field_Value(1, "A000", False)
                     ' Rows with any other A000 value are skipped.
                     If stringA0 = "T154" Then
                         ' A "datb" start uses the file and key given at launch. The key defaults
@@ -286,21 +286,21 @@ EXIT_SUB:
 
                 Recordsets(4) = OpenRecordset(4, 2, "data", 0, Nothing, 0)
 
-                set_Recordset_Index(4, 0, "Key00")
+                Recordset_Index(4, 0) = "Key00"
 
                 '更新先
                 Seek_Recordset(4, "=", Key, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-                If get_Recordset_NoMatch(4, False) = False Then
+                If Recordset_NoMatch(4, False) = False Then
 
-                    If get_Recordset_Field_Value(4, "I000", False) < 35 Then
+                    If Recordset_Field_Value(4, "I000", False) < 35 Then
                         'S03/03追加
-                        AddLog(0, M000, M001, A011, A012, "更新=" + get_Recordset_Field_Value(4, "I000", False).ToString, 1, "ct標準.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
+                        AddLog(0, M000, M001, A011, A012, "更新=" + Recordset_Field_Value(4, "I000", False).ToString, 1, "ct標準.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                         M000 = -1
                         GoTo EXIT_SUB
                     End If
 
-                    If get_Recordset_Field_Value(4, "I000", False) < vbVersion Then
+                    If Recordset_Field_Value(4, "I000", False) < vbVersion Then
 
                         If Data_Update_B_Sub1(frm, A011, A012, Key, LINK, M000, M001, intFlg) = False Then
                             AddLog(0, M000, M001, A011, A012, "", 1, "ct標準.mdb をバージョンアップ出来ませんでした。", "")
@@ -312,7 +312,7 @@ EXIT_SUB:
 
                             Edit_Recordset(4, 0, 0, "")
 
-                            set_Recordset_Field_Value(4, "I000", False, vbVersion)
+                            Recordset_Field_Value(4, "I000", False) = vbVersion
 
                             Update_Recordset(4, 0, 0, "")
 
@@ -386,7 +386,7 @@ EXIT_SUB:
 
         Try
 
-            If get_Recordset_Field_Value(4, "I000", False) < 24 Then
+            If Recordset_Field_Value(4, "I000", False) < 24 Then
 
                 frm._Label_1.Text = "設計書(T041) 更新中"
                 frm._Label_1.Refresh()
@@ -399,13 +399,13 @@ EXIT_SUB:
 
                 ' Only the T041 table is touched, and only when it exists in the design-document
                 ' database.
-                For Each t2Rs In get_Database_TableDefs(2)
+                For Each t2Rs In Database_TableDefs(2)
                     Select Case t2Rs.TABME_NAME
                         Case "T041"
 
                             'FieldsのE010(文字列（長いテキスト)を削除
 
-                            For Each t3Fields As DAO.Field In DaoAccess.get_TableDefs_Fields(3, t2Rs.TABME_NAME)
+                            For Each t3Fields As DAO.Field In DaoAccess.TableDefs_Fields(3, t2Rs.TABME_NAME)
 
                                 Select Case t3Fields.Name
 
@@ -413,7 +413,7 @@ EXIT_SUB:
                                     ' T041 definition in CTV.mdb lists a field of that name.
                                     Case "E010"  '>=23で追加
 
-                                        For Each t2Fields As DAO.Field In DaoAccess.get_TableDefs_Fields(2, t2Rs.TABME_NAME)
+                                        For Each t2Fields As DAO.Field In DaoAccess.TableDefs_Fields(2, t2Rs.TABME_NAME)
 
                                             If t2Fields.Name = t3Fields.Name Then
                                                 Delete_Fields(2, t2Rs.TABME_NAME, t2Fields.Name)
@@ -432,7 +432,7 @@ EXIT_SUB:
                                 ' Its C041 and U041 tables are removed as part of the same step.
                                 OleDbConnections(4) = OpenDatabase(4, 0, LINK, False, False, ";PWD=<LINK_PASSWORD>;")
 
-                                For Each iLink In get_Database_TableDefs(4)
+                                For Each iLink In Database_TableDefs(4)
                                     If iLink.TABME_NAME = "C041" Or iLink.TABME_NAME = "U041" Then
                                         Delete_TableDef(4, iLink.TABME_NAME)
                                     End If
@@ -452,11 +452,11 @@ EXIT_SUB:
 
             End If
 
-            If get_Recordset_Field_Value(4, "I000", False) < 25 Then
+            If Recordset_Field_Value(4, "I000", False) < 25 Then
                 'V3 ct設計書　SFCkyokeiテーブル物理名(M043→Z043)
             End If
 
-            If get_Recordset_Field_Value(4, "I000", False) < 26 Then
+            If Recordset_Field_Value(4, "I000", False) < 26 Then
                 'V3は、１行毎に、作成日時、編集日時、操作者の情報を設けました。
                 'V3 ct設計書　　処理追跡の追加
             End If

@@ -482,9 +482,9 @@ Partial Public Module ModuB
                                     frm._Label_1.Text = "部材集計帳票フォーム 更新中"
                                     frm._Label_1.Refresh()
 
-                                    Recordsets(2) = OpenRecordset(2, 2, .Name, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(2, 0) = "Key00"
-                                    Recordsets(3) = OpenRecordset(3, 3, .Name, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(3, 0) = "Key00"
 
                                     Select Case ProcessDivision

@@ -592,7 +592,7 @@ Partial Module ModuB
 			Recordsets(1) = OpenRecordset(1, 1, "S000")
 			
 			
-			Call set_Recordset_Index(1, 0, "Key00")
+			Recordset_Index(1, 0) = "Key00"
 			
 			MoveFirst_Recordset(1)
 			Do While Recordset_EOF(1) = False

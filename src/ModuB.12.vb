@@ -454,11 +454,13 @@ Proc_E1:
                       ByVal M010 As String, _
                       ByVal M011 As String)
 
-        ' The row is written again while Err holds 3022, 3218 or 3260. Each pass raises L001, so a
-        ' duplicate key moves on to the next number.
+        ' The row is written again while Update_Recordset reports 3022, 3218 or 3260. Each pass
+        ' raises L001, so a duplicate key moves on to the next number.
+        Dim Erc As Integer
         Do
             ' This clears any earlier error so that it cannot cause a retry by itself.
             Err.Clear()
+            Erc = 0
             Call AddNew_Recordset(ix0, 0, 0, "")
             Recordset_Field_Value(ix0, "L000") = L000
 
@@ -474,8 +476,8 @@ Proc_E1:
             Recordset_Field_Value(ix0, "I001") = I001
             Recordset_Field_Value(ix0, "M010") = M010
             Recordset_Field_Value(ix0, "M011") = M011
-            Call Update_Recordset(ix0, 0, 0, "")
-        Loop While Err.Number = 3022 Or Err.Number = 3218 Or Err.Number = 3260
+            Call Update_Recordset(ix0, Erc, 0, "")
+        Loop While Erc = 3022 Or Erc = 3218 Or Erc = 3260
     End Sub
     '*******************************************************************************
     '　機能：指定されたパスのディレクトリを作成する

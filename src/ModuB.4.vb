@@ -378,7 +378,7 @@ EXIT_SUB:
     ''' caller's Seek, because the version is read from its current row.
     ''' </summary>
     Public Function Data_Update_A_Sub1(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, _
-   ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, ByVal intCompact As Integer) As Boolean
+   ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, ByRef intCompact As Integer) As Boolean
 
         Data_Update_A_Sub1 = False
 

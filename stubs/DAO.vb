@@ -230,7 +230,7 @@ Namespace ctV.globDAO
             Dim tbl As String = db.TableName(Name)
             If tbl Is Nothing Then Err.Raise(3265, "DAO", "Item not found in this collection.")
             db.Run("DROP TABLE " & Quote(tbl))
-            If db.GetMeta("", "", "PWD") IsNot Nothing OrElse db.TableName("MSysDao") IsNot Nothing Then db.Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE", tbl)
+            If db.TableName("MSysDao") IsNot Nothing Then db.Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE", tbl)
         End Sub
 
         Friend Shared Function Quote(ByVal name As String) As String
@@ -616,11 +616,12 @@ Namespace ctV.globDAO
             Return 0
         End Function
 
-        ''' <summary>Nulls first; text without regard to case.</summary>
+        ''' <summary>Nulls first; text without regard to case, in Windows' sort order (symbols before
+        ''' letters), as Jet sorts.</summary>
         Private Shared Function CompareValue(ByVal x As Object, ByVal y As Object) As Integer
             If IsDBNull(x) Then Return If(IsDBNull(y), 0, -1)
             If IsDBNull(y) Then Return 1
-            If TypeOf x Is String Then Return String.Compare(CStr(x), CStr(y), StringComparison.OrdinalIgnoreCase)
+            If TypeOf x Is String Then Return String.Compare(CStr(x), CStr(y), CultureInfo.InvariantCulture, CompareOptions.IgnoreCase)
             Return DirectCast(x, IComparable).CompareTo(y)
         End Function
 
@@ -665,8 +666,9 @@ Namespace ctV.globDAO
 
         ''' <summary>After Delete the next row already stands at the current position.</summary>
         Public Sub MoveNext()
+            If deleted Then deleted = False : Return
             If EOF Then Err.Raise(3021, "DAO", "No current record.")
-            If deleted Then deleted = False Else pos += 1
+            pos += 1
         End Sub
 
         Private Function Column(ByVal name As String) As Integer

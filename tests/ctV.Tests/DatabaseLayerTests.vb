@@ -76,14 +76,14 @@ Public Class DatabaseLayerTests
 
     <Fact>
     Sub A_duplicate_log_key_is_retried_under_the_next_number()
-        Dim dir As String = StartLog()
+        StartLog()
         Dim n As Integer = 0
         AddLog(0, 5, n, "", "", "", 0, "first", "")
         n = 0
         AddLog(0, 5, n, "", "", "", 0, "second", "")
         Assert.Equal(2, n)
-        StopLog(dir)
-        Assert.Equal(2, Rows(dir & "CTS.MDB", "SELECT L001 FROM T000 WHERE M010 = 'second'")(0)(0))
+        Assert.Equal({"|0|first|", "|0|second|"}, StopLog())
+        Assert.Equal(2L, Rows(Act_Path & "CTS.MDB", "SELECT L001 FROM T000 WHERE M010 = 'second'")(0)(0))
     End Sub
 
     <Fact>

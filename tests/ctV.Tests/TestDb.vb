@@ -46,27 +46,43 @@ Module TestDb
     End Function
 
     ''' <summary>
-    ''' What Main sets before the jobs: App_Path and Act_Path on a new folder, and the log
-    ''' CTS.MDB open in slot 0 with T000 on Key00.
+    ''' What Main sets before the jobs: App_Path on a new folder, Act_Path on its sys folder,
+    ''' and the log CTS.MDB there open in slot 0 with T000 on Key00. Returns the root folder.
     ''' </summary>
     Function StartLog() As String
-        Dim dir As String = NewFolder()
-        App_Path = dir
-        Act_Path = dir
-        strKub = "" : strDat = "" : strKey = ""
-        MakeDb(dir & "CTS.MDB", LogTable)
-        OpenDatabase(0, 0, dir & "CTS.MDB", False, False, "")
+        Dim root As String = NewFolder()
+        App_Path = root
+        Act_Path = root & "sys" & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(Act_Path)
+        strKub = "" : strDat = "" : strKey = "" : ProcessDivision = 0
+        MakeDb(Act_Path & "CTS.MDB", LogTable)
+        OpenDatabase(0, 0, Act_Path & "CTS.MDB", False, False, "")
         OpenRecordset(0, 0, "T000", 0, Nothing, 0)
         Recordset_Index(0, 0) = "Key00"
-        Return dir
+        Return root
     End Function
 
-    ''' <summary>Closes every slot the jobs use, and returns the log's M010 and M011 texts.</summary>
-    Function StopLog(ByVal dir As String) As List(Of String)
+    ''' <summary>CTsys.mdb in Act_Path with the given S000 rows (A000, A011, A012 each).</summary>
+    Sub MakeSys(ParamArray values As String())
+        Dim sql As New List(Of String) From {"CREATE TABLE S000 (A000 TEXT(50), A011 TEXT(255), A012 TEXT(50)); CREATE UNIQUE INDEX ""S000.Key00"" ON S000 (A000, A011)"}
+        For i As Integer = 0 To values.Length - 1 Step 3
+            sql.Add("INSERT INTO S000 VALUES ('" & values(i) & "', '" & values(i + 1) & "', '" & values(i + 2) & "')")
+        Next
+        MakeDb(Act_Path & "CTsys.mdb", sql.ToArray())
+    End Sub
+
+    ''' <summary>CTV.mdb in App_Path from the shipped template text, then the test's own rows.</summary>
+    Sub MakeTemplate(ParamArray sql As String())
+        MakeDb(App_Path & "CTV.mdb", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CTV.sql")))
+        MakeDb(App_Path & "CTV.mdb", sql)
+    End Sub
+
+    ''' <summary>Closes every slot the jobs use and returns the log rows as "A012|I001|M010|M011".</summary>
+    Function StopLog() As List(Of String)
         For i As Integer = 0 To 4
             Close_Recordset(i)
             Close_Database(i)
         Next
-        Return Rows(dir & "CTS.MDB", "SELECT M010 || '|' || M011 FROM T000 ORDER BY L001").Select(Function(r) CStr(r(0))).ToList()
+        Return Rows(Act_Path & "CTS.MDB", "SELECT A012 || '|' || I001 || '|' || M010 || '|' || M011 FROM T000 ORDER BY L001").Select(Function(r) CStr(r(0))).ToList()
     End Function
 End Module

@@ -50,6 +50,9 @@ Module TestDb
     ''' and the log CTS.MDB there open in slot 0 with T000 on Key00. Returns the root folder.
     ''' </summary>
     Function StartLog() As String
+        ' A rethrown error (GlobB's OpenDatabase) leaves Err set on the test thread, and FileExist
+        ' reads Err.Number; a process starts with it clear.
+        Err.Clear()
         Dim root As String = NewFolder()
         App_Path = root
         Act_Path = root & "sys" & Path.DirectorySeparatorChar

@@ -64,14 +64,18 @@ Public Class DatabaseLayerTests
     End Sub
 
     <Fact>
-    Sub Delete_then_MoveNext_goes_to_the_following_row()
+    Sub Delete_then_MoveNext_goes_to_the_following_row_or_to_EOF()
         Dim file As String = OpenTable("CREATE TABLE T (L000 LONG); CREATE UNIQUE INDEX ""T.Key00"" ON T (L000); INSERT INTO T VALUES (3); INSERT INTO T VALUES (1); INSERT INTO T VALUES (2)", "T")
         Seek_Recordset(2, "=", 1)
         Delete_Recordset(2)
         MoveNext_Recordset(2)
         Assert.Equal(2, Recordset_Field_Value(2, "L000"))
+        MoveLast_Recordset(2)
+        Delete_Recordset(2)
+        MoveNext_Recordset(2)
+        Assert.True(Recordset_EOF(2))
         CloseTable()
-        Assert.Equal(2, Rows(file, "SELECT COUNT(*) FROM T")(0)(0))
+        Assert.Equal(1L, Rows(file, "SELECT COUNT(*) FROM T")(0)(0))
     End Sub
 
     <Fact>

@@ -186,8 +186,7 @@ Public Class DatabaseLayerTests
     <Fact>
     Sub Process_Lock_takes_a_free_lock_and_Process_UnLock_frees_it()
         Dim file As String = NewFolder() & "CTsys.mdb"
-        MakeDb(file, "CREATE TABLE Lock (A000 TEXT(50), A001 TEXT(50), A002 TEXT(50), A003 TEXT(50), M010 LONGTEXT); CREATE UNIQUE INDEX ""Lock.Key00"" ON Lock (A000, A001, A002, A003);" &
-                     "INSERT INTO Lock (A000, A001, A002, A003) VALUES ('Protectfile', 'Protectfile', 'Protectfile', 'Protectfile')")
+        MakeDb(file, LockTable)
         OpenDatabase(1, 0, file, False, False, "")
         Assert.True(Process_Lock("Protectfile"))
         Assert.Equal("Protectfile", Rows(file, "SELECT M010 FROM Lock")(0)(0))

@@ -6,6 +6,7 @@ Imports Mono.Data.Sqlite
 ''' </summary>
 Module TestDb
     Public Const LogTable As String = "CREATE TABLE T000 (L000 LONG, L001 LONG, I000 LONG, D000 DATETIME, A010 TEXT(20), A011 TEXT(255), A012 TEXT(50), I001 LONG, M010 LONGTEXT, M011 LONGTEXT); CREATE UNIQUE INDEX ""T000.Key00"" ON T000 (L000, L001)"
+    Public Const LockTable As String = "CREATE TABLE Lock (A000 TEXT(50), A001 TEXT(50), A002 TEXT(50), A003 TEXT(50), M010 LONGTEXT); CREATE UNIQUE INDEX ""Lock.Key00"" ON Lock (A000, A001, A002, A003); INSERT INTO Lock (A000, A001, A002, A003) VALUES ('Protectfile', 'Protectfile', 'Protectfile', 'Protectfile')"
     Public Const DataTable As String = "CREATE TABLE data (A000 TEXT(50), I000 LONG); CREATE UNIQUE INDEX ""data.Key00"" ON data (A000)"
 
     ''' <summary>A new empty folder, with a trailing separator.</summary>

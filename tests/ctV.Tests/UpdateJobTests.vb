@@ -134,8 +134,7 @@ Public Class UpdateJobTests
     <Fact>
     Sub MainPro_takes_and_releases_the_lock_around_the_protection_check()
         Dim file As String = NewFolder() & "CTsys.mdb"
-        MakeDb(file, "CREATE TABLE Lock (A000 TEXT(50), A001 TEXT(50), A002 TEXT(50), A003 TEXT(50), M010 LONGTEXT); CREATE UNIQUE INDEX ""Lock.Key00"" ON Lock (A000, A001, A002, A003);" &
-                     "INSERT INTO Lock (A000, A001, A002, A003) VALUES ('Protectfile', 'Protectfile', 'Protectfile', 'Protectfile')")
+        MakeDb(file, LockTable)
         OpenDatabase(1, 0, file, False, False, "")
         Assert.Equal(0, MainPro(SkProtection.SkProtection_GI.Instance))
         Close_Database(1)

@@ -26,25 +26,13 @@ Namespace ctV.globDAO
 
     Public Enum RecordsetTypeEnum
         dbOpenTable = 1
-        dbOpenDynaset = 2
-        dbOpenSnapshot = 4
-        dbOpenForwardOnly = 8
     End Enum
 
     Public Enum RecordsetOptionEnum
-        dbDenyWrite = 1
         dbFailOnError = 128
     End Enum
 
     Public Enum DataTypeEnum
-        dbBoolean = 1
-        dbByte = 2
-        dbInteger = 3
-        dbLong = 4
-        dbCurrency = 5
-        dbSingle = 6
-        dbDouble = 7
-        dbDate = 8
         dbText = 10
         dbMemo = 12
     End Enum
@@ -82,7 +70,7 @@ Namespace ctV.globDAO
             If File.Exists(DstName) Then Err.Raise(3204, "DAO", "Database already exists.")
             Dim db As Database = OpenDatabase(SrcName, False, True, Convert.ToString(SrcLocale))
             Try
-                db.Run("VACUUM INTO @p0", DstName)
+                db.Run("VACUUM INTO @p0", Database.NativePath(DstName))
             Finally
                 db.Close()
             End Try
@@ -96,16 +84,20 @@ Namespace ctV.globDAO
 
     Public Class Database
         Friend Conn As SqliteConnection
-        Public ReadOnly Name As String
         Friend ReadOnly IsReadOnly As Boolean
 
         Friend Sub New(ByVal path As String, ByVal [readOnly] As Boolean)
-            Name = path
             IsReadOnly = [readOnly]
-            Conn = New SqliteConnection("Data Source=" & path & ";Pooling=False")
+            Conn = New SqliteConnection("Data Source=" & NativePath(path) & ";Pooling=False")
             Conn.Open()
             Run("PRAGMA busy_timeout = 5000")
         End Sub
+
+        ''' <summary>The code's paths use backslashes, which Mono's IO mapping turns into slashes
+        ''' for managed file access; SQLite opens files itself, so it gets them mapped here.</summary>
+        Friend Shared Function NativePath(ByVal file As String) As String
+            Return If(Path.DirectorySeparatorChar = "/"c, file.Replace("\"c, "/"c), file)
+        End Function
 
         Public Sub Close()
             If Conn IsNot Nothing Then Conn.Close() : Conn.Dispose() : Conn = Nothing
@@ -441,8 +433,6 @@ Namespace ctV.globDAO
             Dim d As String = Trim(Convert.ToString(DefaultValue))
             If d.Length >= 2 AndAlso (d.StartsWith("""") OrElse d.StartsWith("'")) Then Return Cast(d.Substring(1, d.Length - 2))
             If IsNumeric(d) Then Return Cast(Val(d))
-            If String.Equals(d, "True", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(d, "Yes", StringComparison.OrdinalIgnoreCase) Then Return Cast(True)
-            If String.Equals(d, "False", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(d, "No", StringComparison.OrdinalIgnoreCase) Then Return Cast(False)
             Return DBNull.Value
         End Function
     End Class
@@ -702,10 +692,6 @@ Namespace ctV.globDAO
             If deleted OrElse EOF Then Err.Raise(3021, "DAO", "No current record.")
             buffer = CType(rows(pos).Values.Clone(), Object())
             editMode = 2
-        End Sub
-
-        Public Sub CancelUpdate()
-            editMode = 0
         End Sub
 
         ''' <summary>Writes the AddNew or Edit buffer; a duplicate on a unique index raises 3022.

@@ -198,12 +198,17 @@ Public Class DatabaseLayerTests
     End Sub
 
     <Fact>
-    Sub CompactDatabase_writes_a_new_file_that_keeps_data_and_password()
+    Sub CompactDatabase_writes_a_new_file_that_keeps_data_and_password_through_backslash_paths()
         Dim dir As String = NewFolder()
         MakeDb(dir & "s.mdb", DataTable, "INSERT INTO data VALUES ('設計書', 26)", "CREATE TABLE MSysDao (Tbl TEXT, Obj TEXT, Prop TEXT, Val TEXT); INSERT INTO MSysDao VALUES ('', '', 'PWD', 'pw')")
-        CompactDatabase(dir & "s.mdb", dir & "d.mdb", Nothing, Nothing, ";PWD=pw")
-        Assert.Equal(26L, Rows(dir & "d.mdb", "SELECT I000 FROM data")(0)(0))
-        Assert.ThrowsAny(Of Exception)(Sub() OpenDatabase(2, 0, dir & "d.mdb", False, False, ""))
+        Directory.CreateDirectory(dir & "temp")
+        ' The code names its files with backslashes, as in Act_Path & "temp\temp.mdb".
+        CompactDatabase(dir & "s.mdb", dir & "temp\d.mdb", Nothing, Nothing, ";PWD=pw")
+        Assert.Equal(26L, Rows(Path.Combine(dir, "temp", "d.mdb"), "SELECT I000 FROM data")(0)(0))
+        Assert.ThrowsAny(Of Exception)(Sub() OpenDatabase(2, 0, dir & "temp\d.mdb", False, False, ""))
+        OpenDatabase(2, 0, dir & "temp\d.mdb", False, False, ";PWD=pw")
+        Assert.Equal({"data"}, Database_TableDefs(2).Select(Function(t) t.TABME_NAME).ToArray())
+        Close_Database(2)
         File.WriteAllText(dir & "e.mdb", "")
         CompactDatabase(dir & "s.mdb", dir & "e.mdb", Nothing, Nothing, ";PWD=pw")
         Assert.Equal(0L, New FileInfo(dir & "e.mdb").Length)

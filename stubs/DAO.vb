@@ -598,6 +598,15 @@ Namespace ctV.globDAO
             rows.AddRange(ordered)
         End Sub
 
+        ''' <summary>Puts a new or changed row where the current index orders it.</summary>
+        Private Sub Place(ByVal row As Row)
+            Dim at As Integer = rows.IndexOf(row)
+            If at >= 0 AndAlso keyCols.Length = 0 Then Return
+            If at >= 0 Then rows.RemoveAt(at)
+            Dim i As Integer = rows.FindIndex(Function(r) CompareKeys(r.Values, row.Values, keyCols.Length) > 0)
+            rows.Insert(If(i < 0, rows.Count, i), row)
+        End Sub
+
         Private Function CompareKeys(ByVal a() As Object, ByVal b() As Object, ByVal n As Integer) As Integer
             For i As Integer = 0 To n - 1
                 Dim c As Integer = CompareValue(a(keyCols(i)), b(keyCols(i)))
@@ -700,21 +709,21 @@ Namespace ctV.globDAO
             If editMode = 0 Then Err.Raise(3020, "DAO", "Update or CancelUpdate without AddNew or Edit.")
             Dim args As Object() = buffer.Select(Function(v) If(TypeOf v Is Date, CType(v, Date).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture), v)).ToArray()
             Dim names As String() = cols.Select(Function(c) TableDefs.Quote(c.Name)).ToArray()
-            Dim current As Row = If(deleted OrElse EOF, Nothing, rows(pos))
+            Dim current As Row = If(EOF, Nothing, rows(pos))
             Try
                 If editMode = 1 Then
                     db.Run("INSERT INTO " & TableDefs.Quote(tbl) & " (" & String.Join(", ", names) & ") VALUES (" & String.Join(", ", names.Select(Function(c, i) "@p" & i)) & ")", args)
-                    rows.Add(New Row With {.Id = CLng(db.Query("SELECT last_insert_rowid()")(0)(0)), .Values = buffer})
+                    Place(New Row With {.Id = CLng(db.Query("SELECT last_insert_rowid()")(0)(0)), .Values = buffer})
                 Else
                     db.Run("UPDATE " & TableDefs.Quote(tbl) & " SET " & String.Join(", ", names.Select(Function(c, i) c & " = @p" & i)) & " WHERE rowid = " & current.Id, args)
                     current.Values = buffer
+                    Place(current)
                 End If
             Catch ex As SqliteException
                 If ex.Message.Contains("UNIQUE") Then Err.Raise(3022, "DAO", "The changes you requested to the table were not successful because they would create duplicate values in the index, primary key, or relationship.")
                 Err.Raise(3146, "DAO", ex.Message)
             End Try
             editMode = 0
-            Sort()
             pos = If(current Is Nothing, rows.Count, rows.IndexOf(current))
         End Sub
 

@@ -132,7 +132,7 @@ Namespace ctV.globDAO
         End Function
 
         Friend Function GetMeta(ByVal tbl As String, ByVal obj As String, ByVal prop As String) As String
-            If Query("SELECT name FROM sqlite_master WHERE name = 'MSysDao'").Count = 0 Then Return Nothing
+            If TableName("MSysDao") Is Nothing Then Return Nothing
             Dim rows = Query("SELECT Val FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE AND Obj = @p1 COLLATE NOCASE AND Prop = @p2", tbl, obj, prop)
             Return If(rows.Count = 0, Nothing, Convert.ToString(rows(0)(0)))
         End Function
@@ -141,6 +141,12 @@ Namespace ctV.globDAO
             Run("CREATE TABLE IF NOT EXISTS MSysDao (Tbl TEXT, Obj TEXT, Prop TEXT, Val TEXT)")
             Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE AND Obj = @p1 COLLATE NOCASE AND Prop = @p2", tbl, obj, prop)
             If val IsNot Nothing Then Run("INSERT INTO MSysDao (Tbl, Obj, Prop, Val) VALUES (@p0, @p1, @p2, @p3)", tbl, obj, prop, val)
+        End Sub
+
+        ''' <summary>Removes the MSysDao rows of a table, or of one of its fields or indexes.</summary>
+        Friend Sub DropMeta(ByVal tbl As String, Optional ByVal obj As String = Nothing)
+            If TableName("MSysDao") Is Nothing Then Return
+            Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE AND (@p1 IS NULL OR Obj = @p1 COLLATE NOCASE)", tbl, obj)
         End Sub
 
         ''' <summary>The stored name of a table, or Nothing.</summary>
@@ -222,7 +228,7 @@ Namespace ctV.globDAO
             Dim tbl As String = db.TableName(Name)
             If tbl Is Nothing Then Err.Raise(3265, "DAO", "Item not found in this collection.")
             db.Run("DROP TABLE " & Quote(tbl))
-            If db.TableName("MSysDao") IsNot Nothing Then db.Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE", tbl)
+            db.DropMeta(tbl)
         End Sub
 
         Friend Shared Function Quote(ByVal name As String) As String
@@ -472,7 +478,7 @@ Namespace ctV.globDAO
             Catch ex As SqliteException
                 Err.Raise(3280, "DAO", "Can't delete a field that is part of an index or is needed by the system.")
             End Try
-            If db.TableName("MSysDao") IsNot Nothing Then db.Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE AND Obj = @p1 COLLATE NOCASE", tbl, f.Name)
+            db.DropMeta(tbl, f.Name)
         End Sub
     End Class
 
@@ -520,7 +526,7 @@ Namespace ctV.globDAO
             If idx Is Nothing Then Err.Raise(3265, "DAO", "Item not found in this collection.")
             Dim full As String = If(db.Query("SELECT name FROM sqlite_master WHERE type = 'index' AND name = @p0 COLLATE NOCASE", tbl & "." & idx.Name).Count > 0, tbl & "." & idx.Name, idx.Name)
             db.Run("DROP INDEX " & TableDefs.Quote(full))
-            If db.TableName("MSysDao") IsNot Nothing Then db.Run("DELETE FROM MSysDao WHERE Tbl = @p0 COLLATE NOCASE AND Obj = @p1 COLLATE NOCASE", tbl, idx.Name)
+            db.DropMeta(tbl, idx.Name)
         End Sub
     End Class
 

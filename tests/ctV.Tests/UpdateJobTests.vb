@@ -66,11 +66,16 @@ Public Class UpdateJobTests
     Sub Data_Update_C_upgrades_a_user_database_from_26_to_37_with_its_formula_rewrites()
         Dim root As String = StartLog()
         Dim user As String = root & "ﾕｰｻﾞｰ.mdb"
+        ' A form key: a three-character prefix, a 20-digit counter and "0000".
+        Dim formKey = Function(prefix As String, n As Integer) prefix & n.ToString(StrDup(20, "0")) & "0000"
         MakeDb(user, DataTable, "INSERT INTO data VALUES ('基本_ﾕｰｻﾞｰ', 26)",
+               "CREATE TABLE T284 (L000 LONG, A000 TEXT(255), A004 TEXT(255)); CREATE UNIQUE INDEX ""T284.Key00"" ON T284 (L000, A000); CREATE INDEX ""T284.Key01"" ON T284 (L000, A004, A000); INSERT INTO T284 VALUES (0, '" & formKey("USR", 1) & "', '帳票A')",
+               "CREATE TABLE T282 (L000 LONG, A000 TEXT(255), L001 LONG, E010 LONGTEXT, E011 LONGTEXT, E012 LONGTEXT, E013 LONGTEXT); CREATE INDEX ""T282.Key00"" ON T282 (L000, A000, L001); INSERT INTO T282 (L000, A000) VALUES (0, '" & formKey("USR", 1) & "')",
                "CREATE TABLE T281 (L000 LONG, M020 LONGTEXT, M021 LONGTEXT); CREATE UNIQUE INDEX ""T281.Key00"" ON T281 (L000); INSERT INTO T281 VALUES (1, 'a+階層形式表示ﾚﾍﾞﾙ+階層形式表示ﾚﾍﾞﾙ', NULL)",
                "CREATE TABLE T216 (L000 LONG, L001 LONG, D000 DATETIME, D001 DATETIME, A010 TEXT(20)); CREATE UNIQUE INDEX ""T216.Key00"" ON T216 (L000, L001, D000, D001)")
         MakeSys("T254", user, "T254")
-        MakeTemplate("ALTER TABLE T216 ADD COLUMN A010 TEXT(20); INSERT INTO T216 VALUES (0, 9, '1997-01-01 00:00:00', '2099-12-31 00:00:00', 'new'); INSERT INTO T216 VALUES (0, 8, '1997-01-01 00:00:00', '2099-12-31 00:00:00', 'other')")
+        MakeTemplate("ALTER TABLE T216 ADD COLUMN A010 TEXT(20); INSERT INTO T216 VALUES (0, 9, '1997-01-01 00:00:00', '2099-12-31 00:00:00', 'new'); INSERT INTO T216 VALUES (0, 8, '1997-01-01 00:00:00', '2099-12-31 00:00:00', 'other')",
+                     "INSERT INTO T284 VALUES (0, '" & formKey("SYS", 7) & "', '帳票A'); INSERT INTO T282 (L000, A000) VALUES (0, '" & formKey("SYS", 7) & "')")
         Data_Update_C(UpgradeForm.DefInstance, 1, 0)
         Dim log As List(Of String) = StopLog()
         Assert.Equal({"更新=27", "更新=28", "更新=29", "更新=30", "更新=31", "更新=34", "更新=35", "更新=35", "更新=36", "更新=37", "バージョン=37", ""}, log.Select(Function(l) l.Split("|"c)(0)).ToArray())
@@ -78,6 +83,9 @@ Public Class UpdateJobTests
         Assert.Equal(37, Version(user, "基本_ﾕｰｻﾞｰ"))
         Assert.Equal("a+階層形式印刷ﾚﾍﾞﾙ+階層形式印刷ﾚﾍﾞﾙ", Rows(user, "SELECT M020 FROM T281")(0)(0))
         Assert.Equal({"new"}, Rows(user, "SELECT A010 FROM T216").Select(Function(r) CStr(r(0))).ToArray())
+        ' Step 34: the template's form replaces the user's under a new key, and its T282 row follows it.
+        Assert.Equal({formKey("SYS", 1) & " 帳票A"}, Rows(user, "SELECT A000 || ' ' || A004 FROM T284").Select(Function(r) CStr(r(0))).ToArray())
+        Assert.Equal({formKey("SYS", 1)}, Rows(user, "SELECT A000 FROM T282").Select(Function(r) CStr(r(0))).ToArray())
     End Sub
 
     <Fact>

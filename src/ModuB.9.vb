@@ -116,7 +116,7 @@ Partial Module ModuB
                         End If
 
                         ' Levels 1 and 2 are renumbered in bands from the top down. Each band
-                        ' first deletes whatever sits at its target numbers, then moves rows up by
+                        ' first deletes the targets that no source holds, then moves rows up by
                         ' a fixed gap, then inserts blank rows into the gaps. Net result: old
                         ' 29–34 become 37–42 (+8), old 26–28 become 32–34 (+6), old 23–25 become
                         ' 27–29 (+4) and old 20–22 become 22–24 (+2). New rows appear at 20, 21,
@@ -273,7 +273,7 @@ Partial Module ModuB
                             Next
                         Next
 
-                        For s1 = 24 To 22 Step -1
+                        For s1 = 24 To 23 Step -1
                             For L000 = 1 To 2
                                 s2 = s1.ToString("0000000000")
                                 Seek_Recordset(2, "=", L000, A001, I000, s2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -1555,7 +1555,7 @@ Label_D_Update_D_Sub1_e0:
                                         s1 = 43
                                         s2 = s1.ToString("0000000000")
                                         Hash_txt.Add((s1 - 43).ToString, "0")
-                                        Seek_Recordset(2, "=", L001, A001, I000, s2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                        Seek_Recordset(2, "=", L000, A001, I000, s2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                         If Not Recordset_NoMatch(2, False) Then
                                             Hash_txt((s1 - 43).ToString) = SNull(2, "M010")
                                         End If

@@ -104,6 +104,24 @@ Public Class UpdateJobTests
     End Sub
 
     <Fact>
+    Sub Data_Update_D_from_62_moves_slots_20_to_22_up_by_two_and_fills_slots_44_to_46_from_each_level()
+        Dim root As String = StartLog()
+        Dim learn As String = root & "学習.mdb"
+        MakeDb(learn, DataTable, "INSERT INTO data VALUES ('学習', 62)",
+               "CREATE TABLE T330 (B000 LONG, L000 LONG, A000 TEXT(50), I000 LONG, A001 TEXT(50), M010 LONGTEXT, M900 LONGTEXT); CREATE UNIQUE INDEX ""T330.Key00"" ON T330 (L000, A000, I000, A001)",
+               "INSERT INTO T330 (L000, A000, I000, A001, M010) VALUES (1, 'T000_ss', 30, '0000000020', 'a20'), (1, 'T000_ss', 30, '0000000021', 'a21'), (1, 'T000_ss', 30, '0000000022', 'a22')",
+               "INSERT INTO T330 (L000, A000, I000, A001, M010) VALUES (0, 'E200_ss', 21, '0000000043', 'y0'), (1, 'E200_ss', 21, '0000000043', 'y1')")
+        MakeSys("T330", learn, "T330")
+        MakeTemplate()
+        Data_Update_D(UpgradeForm.DefInstance, 1, 0)
+        Assert.Equal("バージョン=69|0|ct学習.mdb を更新しました。|", StopLog().Last())
+        ' Step 63: 22 → 24, 21 → 23, 20 → 22.
+        Assert.Equal({"22 a20", "23 a21", "24 a22"}, Rows(learn, "SELECT CAST(A001 AS INTEGER) || ' ' || M010 FROM T330 WHERE L000 = 1 AND A000 = 'T000_ss' AND A001 BETWEEN '0000000022' AND '0000000024' ORDER BY A001").Select(Function(r) CStr(r(0))).ToArray())
+        ' Step 67: each level's new slots 44–46 take that level's slot 43.
+        Assert.Equal({"0 y0 y0 y0", "1 y1 y1 y1"}, Rows(learn, "SELECT L000 || ' ' || group_concat(M010, ' ') FROM T330 WHERE A000 = 'E200_ss' AND I000 = 21 AND A001 BETWEEN '0000000044' AND '0000000046' GROUP BY L000 ORDER BY L000").Select(Function(r) CStr(r(0))).ToArray())
+    End Sub
+
+    <Fact>
     Sub Data_Update_E_refreshes_the_T400_category_and_copies_T430_T436_with_their_description()
         Dim root As String = StartLog()
         Dim other As String = root & "その他.mdb"

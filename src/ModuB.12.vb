@@ -501,7 +501,7 @@ Proc_E1:
                 Do While intPos > 0
                     strDir = Left(strPath, intPos - 1)
                     If FileSystemObject("FolderExists", strDir, "") = 0 Then
-                        Call FileSystemObject("CreateFolder", strDir, "")
+                        If FileSystemObject("CreateFolder", strDir, "") <> 0 Then Return -1
                     End If
 
                     intPos = InStr(intPos + 1, strPath, "\")
@@ -509,7 +509,7 @@ Proc_E1:
                 ' The last segment has no trailing backslash, so it is created here after the
                 ' loop.
                 If FileSystemObject("FolderExists", strPath, "") = 0 Then
-                    Call FileSystemObject("CreateFolder", strPath, "")
+                    If FileSystemObject("CreateFolder", strPath, "") <> 0 Then Return -1
                 End If
 
             End If

@@ -301,14 +301,9 @@ Partial Module ModuB
 											
 											intAct = False
 											
-											strDir = LCase(.FileName)
-											
-											' Strips the file name to leave the chosen folder,
-											' lower-cased, with no trailing backslash. That folder
-											' is remembered as the next default.
-											Do While Mid(strDir, Len(strDir), 1) <> "\"
-												strDir = Left(strDir, Len(strDir) - 1)
-											Loop 
+											' The chosen file's folder, as the dialog gives it, is
+											' remembered as the next default.
+											strDir = System.IO.Path.GetDirectoryName(.FileName)
 											If Mid(strDir, Len(strDir), 1) = "\" Then
 												strDir = Left(strDir, Len(strDir) - 1)
 											End If

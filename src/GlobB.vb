@@ -181,8 +181,8 @@ Public Module GlobB
             Return val
         End Get
         Set(value As Object)
-            ' Any failure during normalizing or storing is swallowed here. The field then keeps
-            ' its previous value, and the caller gets no error code or message.
+            ' Any failure during normalizing or storing reaches the caller, so a write that did
+            ' not happen is not taken for one that did.
             Try
                 Select Case Left$(strField, 1)
                     Case "A", "M"
@@ -219,12 +219,12 @@ Public Module GlobB
                             If value Is DBNull.Value Then
                             Else
                                 ' A value that is already a date is stored as is. A number is
-                                ' converted with CInt first, so it must fit in Int32. Any other
-                                ' text becomes Date.MinValue instead of null.
+                                ' a date serial number (45000 is 2023/03/15). Any other text
+                                ' becomes Date.MinValue instead of null.
                                 If IsDate(value) = True Then
                                 Else
                                     If IsNumeric(value) Then
-                                        value = Date.FromBinary(CInt(value))
+                                        value = Date.FromOADate(CDbl(value))
                                     Else
                                         value = Date.MinValue
                                     End If
@@ -242,6 +242,7 @@ Public Module GlobB
                 End Select
                 DaoAccess.Recordset_Field_SetValue(intRecordset, strField, value)
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property

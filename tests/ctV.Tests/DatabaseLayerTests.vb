@@ -38,9 +38,14 @@ Public Class DatabaseLayerTests
         Edit_Recordset(2)
         Recordset_Field_Value(2, "I000") = "12"
         Recordset_Field_Value(2, "A000") = Nothing
+        ' A number written to a D field is a date serial number.
+        Recordset_Field_Value(2, "D000") = 45000
+        ' A value the field cannot take reaches the caller.
+        Assert.ThrowsAny(Of Exception)(Sub() Recordset_Field_Value(2, "I000") = "abc")
         Update_Recordset(2)
         Assert.Equal(12, Recordset_Field_Value(2, "I000"))
         Assert.Equal("", Recordset_Field_Value(2, "A000"))
+        Assert.Equal(New Date(2023, 3, 15), Recordset_Field_Value(2, "D000"))
         CloseTable()
     End Sub
 

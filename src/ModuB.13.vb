@@ -48,14 +48,21 @@ Partial Public Module ModuB
         Return IDX
     End Function
 
+    ''' <summary>
+    ''' What this process writes after the lock's name into Lock.M010: the machine and the process,
+    ''' so that another instance taking the same lock reads back a holder that is not its own.
+    ''' </summary>
+    Private ReadOnly LockHolder As String = "," & Environment.MachineName & "," & Process.GetCurrentProcess().Id
+
     '''---------------------------------------------------------------------------------------
     ''' <summary>
     '''     Process_Lock --- 処理名でロックを取得する </summary>
     '''---------------------------------------------------------------------------------------
     Public Function Process_Lock(ByVal ProcessName As String) As Boolean
         ' Only one caller can claim the lock because the UPDATE sets M010 only while it is Null.
-        ' The read-back then confirms who holds it. Returns False if the row is missing, is held
-        ' under another name, or any step throws. When cDEBUG is not 0 the body is compiled out
+        ' The read-back then confirms who holds it: the name followed by this process's
+        ' LockHolder. Returns False if the row is missing, is held under another name or by
+        ' another instance, or any step throws. When cDEBUG is not 0 the body is compiled out
         ' and the result is always False.
         Dim rtn As Boolean = False
         Dim SQL As String = ""
@@ -68,7 +75,7 @@ Partial Public Module ModuB
             Dim sqlName As String = Replace(ProcessName, "'", "''")
             ' The Lock row must already exist with the name in all four key columns A000 to A003.
             ' This UPDATE never inserts a row.
-            SQL = "UPDATE Lock SET Lock.M010 = '" & sqlName & "' WHERE" &
+            SQL = "UPDATE Lock SET Lock.M010 = '" & Replace(ProcessName & LockHolder, "'", "''") & "' WHERE" &
                 " (((Lock.A000)='" & sqlName & "')" &
                 " AND ((Lock.A001)='" & sqlName & "')" &
                 " AND ((Lock.A002)='" & sqlName & "')" &
@@ -80,9 +87,8 @@ Partial Public Module ModuB
             Recordset_Index(1, 0) = "Key00"
             Call Seek_Recordset(1, "=", ProcessName, ProcessName, ProcessName, ProcessName, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             If Recordset_NoMatch(1, False) = False Then
-                ' M010 holds the name itself. A second call with the same name returns True even
-                ' though its UPDATE matched nothing.
-                If SNull(1, "M010") = ProcessName Then
+                ' Another instance under the same name holds it with its own machine and process.
+                If SNull(1, "M010") = ProcessName & LockHolder Then
                     rtn = True
                 Else
                     rtn = False
@@ -95,6 +101,7 @@ Partial Public Module ModuB
             Recordsets(1) = Nothing
         Catch ex As Exception
             rtn = False
+            Call Close_Recordset(1)
         End Try
 
 #End If
@@ -102,7 +109,8 @@ Partial Public Module ModuB
     End Function
 
     ''' <summary>
-    ''' LockName defaults to ProcessName and is written back to the caller through ByRef.
+    ''' LockName defaults to ProcessName with this process's LockHolder, as Process_Lock writes it,
+    ''' and is written back to the caller through ByRef.
     ''' </summary>
     Public Function Process_UnLock(ByVal ProcessName As String, Optional ByRef LockName As String = "") As Boolean
         Dim rtn As Boolean = False
@@ -110,7 +118,7 @@ Partial Public Module ModuB
 
         Try
             If Len(LockName) = 0 Then
-                LockName = ProcessName
+                LockName = ProcessName & LockHolder
             End If
             Dim sqlName As String = Replace(ProcessName, "'", "''")
             ' The lock is cleared only when M010 equals LockName. A lock held under another name
@@ -142,6 +150,7 @@ Partial Public Module ModuB
             Recordsets(1) = Nothing
         Catch ex As Exception
             rtn = False
+            Call Close_Recordset(1)
         End Try
         Return rtn
 

@@ -194,11 +194,15 @@ Public Class DatabaseLayerTests
         MakeDb(file, LockTable)
         OpenDatabase(1, 0, file, False, False, "")
         Assert.True(Process_Lock("Protectfile"))
-        Assert.Equal("Protectfile", Rows(file, "SELECT M010 FROM Lock")(0)(0))
+        Assert.False(IsDBNull(Rows(file, "SELECT M010 FROM Lock")(0)(0)))
         Assert.False(Process_UnLock("Protectfile", "Download"))
         Assert.True(Process_UnLock("Protectfile"))
         Assert.True(IsDBNull(Rows(file, "SELECT M010 FROM Lock")(0)(0)))
         Assert.False(Process_Lock("Other"))
+        ' Another instance holds the lock under the same name: it is not taken, nor freed.
+        MakeDb(file, "UPDATE Lock SET M010 = 'Protectfile'")
+        Assert.False(Process_Lock("Protectfile"))
+        Assert.False(Process_UnLock("Protectfile"))
         Close_Database(1)
     End Sub
 

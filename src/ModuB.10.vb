@@ -12,7 +12,7 @@ Partial Public Module ModuB
 	''' "date", the path comes from strDat and the key from strKey (default "その他") instead of the
 	''' row's A011.
 	''' </summary>
-	Public Sub Data_Update_E(ByVal frm As Object, ByVal M000 As Integer, ByRef M001 As Integer)
+	Public Sub Data_Update_E(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer)
 		Dim A000, A011, A012, keys, dbPath As String
 		'----------------------------------------------------------
 		' DBオープン
@@ -70,6 +70,7 @@ Partial Public Module ModuB
 			OleDbConnections(1) = Nothing
 
 		Catch ex As Exception
+			Call Close_Recordset(1) : Call Close_Database(1)
 			AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
 
 		End Try
@@ -79,7 +80,7 @@ Partial Public Module ModuB
     ''' Returns True only when the file was actually upgraded. It returns False for an empty or
     ''' missing path, an unknown key, a file already current, or any failure.
     ''' </summary>
-    Public Function Data_Update_E_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+    Public Function Data_Update_E_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
         Dim result As Boolean = False
         Dim now_v As Integer = 0
@@ -110,6 +111,7 @@ Partial Public Module ModuB
                         If Recordset_Field_Value(4, "I000", False) < 179 Then
                             Call AddLog(0, M000, M001, A011, A012, "更新=" & Recordset_Field_Value(4, "I000", False).ToString, 1, "ctその他.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                             M000 = -1
+                            Call Close_Recordset(4) : Call Close_Database(2)
                             Exit Function
                         End If
 
@@ -142,12 +144,14 @@ Partial Public Module ModuB
                             If Data_Update_E_Sub1(frm, A011, A012, Key, M000, M001) = False Then
                                 Call AddLog(0, M000, M001, A011, A012, "", 1, "ctその他.mdb をバージョンアップ出来ませんでした。", "")
                                 M000 = -1
+                                Call Close_Recordset(4) : Call Close_Database(2)
                                 Exit Function
                             End If
 
                             If Data_Update_E_Sub2(frm, A011, A012, Key, M000, M001) = False Then
                                 Call AddLog(0, M000, M001, A011, A012, "", 1, "ctその他.mdb をバージョンアップ出来ませんでした。", "")
                                 M000 = -1
+                                Call Close_Recordset(4) : Call Close_Database(2)
                                 Exit Function
                             End If
 
@@ -178,6 +182,7 @@ Partial Public Module ModuB
             End If
 
         Catch ex As Exception
+            Call Close_Recordset(4) : Call Close_Database(2)
             Call AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
             M000 = -1
         End Try

@@ -9,7 +9,7 @@ Partial Module ModuB
 	''' and slot 2 must be open with T400 among its TableDefs. M000, M001, A011 and A012 are passed
 	''' straight through to AddLog for every entry.
 	''' </summary>
-	Public Function Data_Update_E_Sub1(ByVal frm As Object, ByVal A011 As String, ByRef A012 As String, ByVal Key As String, ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+	Public Function Data_Update_E_Sub1(ByVal frm As Object, ByVal A011 As String, ByRef A012 As String, ByVal Key As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
 		Dim i As Integer
 		Dim fn_return_value As Boolean
@@ -2249,6 +2249,7 @@ Partial Module ModuB
             fn_return_value = True
 
         Catch ex As Exception
+            Call Close_Recordset(2) : Call Close_Recordset(3) : Call Close_Database(3)
 
             ' The message and stack trace are logged with status 1. Stages finished before the
             ' exception stay applied; nothing here undoes them.

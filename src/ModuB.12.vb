@@ -14,7 +14,7 @@ Partial Public Module ModuB
                                ByVal A011 As String, _
                                ByRef A012 As String, _
                                ByVal Key As String, _
-                               ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+                               ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
         Dim strDatx As String
         Dim strTemp As String
 
@@ -125,6 +125,7 @@ Partial Public Module ModuB
             ' True here means no exception was raised, not that any table was updated.
             Data_Update_E_Sub2 = True
         Catch ex As Exception
+            Call Close_Recordset(3) : Call Close_Recordset(2) : Call Close_Database(3)
             Call AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
             M000 = -1
         End Try
@@ -134,7 +135,7 @@ Partial Public Module ModuB
     '　機能：ctsys.mdb  を更新する
     '**********************************************************************************
     Public Sub Data_Update_S(ByVal frm As Object, _
-                             ByVal M000 As Integer, ByRef M001 As Integer)
+                             ByRef M000 As Integer, ByRef M001 As Integer)
 
         Dim strKeyx As String
         Dim A011 As String
@@ -176,7 +177,7 @@ Partial Public Module ModuB
     '   　   A011     I   -   ctSysファイルパス(フルパス)
     '   　   A012     I   -   物理テーブル
     '   　   Key      I   -   更新キー値
-    '   　   M000     I   -   ログ登録用
+    '   　   M000     I/O -   ログ登録用
     '   　   M001     I/O -   　　　〃
     '　戻値：
     '   　   True   - 成功
@@ -186,7 +187,7 @@ Partial Public Module ModuB
                                    ByVal A011 As String, _
                                    ByVal A012 As String, _
                                    ByVal Key As String, _
-                                   ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+                                   ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
         Dim intVer As Integer
 
         Data_Update_S_Sub = False
@@ -247,6 +248,7 @@ Proc_E1:
 
             End If
         Catch ex As Exception
+            Call Close_Recordset(4) : Call Close_Database(2)
             Call AddLog(0, M000, M001, A011, A012, "", 1, "", Err.Description)
             M000 = -1
         End Try
@@ -256,11 +258,11 @@ Proc_E1:
     '**********************************************************************************
     '　機能：ctlink.mdb  を更新する 共通フォルダのすべてのctlink.mdb
     '　引数：
-    '   　   M000     I   -   ログ登録用
+    '   　   M000     I/O -   ログ登録用
     '   　   M001     I/O -   　　　〃
     '**********************************************************************************
     Public Sub Data_Update_L(ByVal frm As Object, _
-                             ByVal M000 As Integer, ByRef M001 As Integer)
+                             ByRef M000 As Integer, ByRef M001 As Integer)
 
         Dim strType As String
         Dim strKey As String
@@ -314,6 +316,7 @@ Proc_E1:
             OleDbConnections(1) = Nothing
 
         Catch ex As Exception
+            Call Close_Recordset(1) : Call Close_Database(1)
             Call AddLog(0, M000, M001, strDatx, A012, "", 1, "", Err.Description)
             M000 = -1
         End Try
@@ -326,7 +329,7 @@ Proc_E1:
     '   　   A011     I   -   ctLinkファイルパス(フルパス)
     '   　   A012     I   -   物理テーブル
     '   　   Key      I   -   更新キー値
-    '   　   M000     I   -   ログ登録用
+    '   　   M000     I/O -   ログ登録用
     '   　   M001     I/O -   　　　〃
     '　戻値：
     '   　   True   - 成功
@@ -336,7 +339,7 @@ Proc_E1:
                                ByVal A011 As String, _
                                ByVal A012 As String, _
                                ByVal Key As String, _
-                               ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+                               ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
         Dim intVer As Integer
 
         Data_Update_L_Sub = False
@@ -397,6 +400,7 @@ Proc_E1:
 
             End If
         Catch ex As Exception
+            Call Close_Recordset(4) : Call Close_Database(2)
             Call AddLog(0, M000, M001, A011, A012, "", 1, "", Err.Description)
             M000 = -1
         End Try

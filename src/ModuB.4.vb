@@ -13,7 +13,7 @@ Partial Module ModuB
     ''' Data_Update_A_Sub1 succeeds, so a failed run keeps the old number and every step runs again
     ''' next time.
     ''' </summary>
-    Public Function Data_Update_A_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+    Public Function Data_Update_A_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
         Data_Update_A_Sub = False
 
@@ -52,6 +52,7 @@ Partial Module ModuB
                         'S03/03追加
                         AddLog(0, M000, M001, A011, A012, "更新=" + Recordset_Field_Value(4, "I000", False).ToString, 1, "ct設計書.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                         M000 = -1
+                        Close_Recordset(4) : Close_Database(2)
                         GoTo EXIT_SUB
                     End If
 
@@ -87,6 +88,7 @@ Partial Module ModuB
                         If Data_Update_A_Sub1(frm, A011, A012, Key, LINK, M000, M001, blnOptimization) = False Then
                             AddLog(0, M000, M001, A011, A012, "", 1, "ct設計書.mdb をバージョンアップ出来ませんでした。", "")
                             M000 = -1
+                            Close_Recordset(4) : Close_Database(2)
                             GoTo EXIT_SUB
                         Else
 
@@ -154,6 +156,7 @@ Partial Module ModuB
             End If
 
         Catch ex As Exception
+            Close_Recordset(4) : Close_Database(2)
             AddLog(0, M000, M001, A011, A012, "", 1, "", Err.Description)
             M000 = -1
         End Try
@@ -166,7 +169,7 @@ EXIT_SUB:
     ''' Walks the S000 table in CTsys.mdb and upgrades the standard database named by each T154 row.
     ''' Failures are logged and do not stop the caller.
     ''' </summary>
-    Public Sub Data_Update_B(ByVal frm As Object, ByVal M000 As Integer, ByRef M001 As Integer, Optional ByVal blnHyo2 As Boolean = False)
+    Public Sub Data_Update_B(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer, Optional ByVal blnHyo2 As Boolean = False)
         Dim strGlobalDb As String = ""
 
         Dim stringA012 As String = ""
@@ -251,6 +254,7 @@ EXIT_SUB:
             OleDbConnections(1) = Nothing
 
         Catch ex As Exception
+            Close_Recordset(1) : Close_Database(1)
             AddLog(0, M000, M001, stringA011, str設計書, "", 1, "", ex.Message)
         End Try
 
@@ -263,7 +267,7 @@ EXIT_SUB:
     ''' returns True only when an upgrade ran and the new version was written, so a file that is
     ''' already current also returns False.
     ''' </summary>
-    Public Function Data_Update_B_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer) As Boolean
+    Public Function Data_Update_B_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
         Data_Update_B_Sub = False
 
@@ -297,6 +301,7 @@ EXIT_SUB:
                         'S03/03追加
                         AddLog(0, M000, M001, A011, A012, "更新=" + Recordset_Field_Value(4, "I000", False).ToString, 1, "ct標準.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                         M000 = -1
+                        Close_Recordset(4) : Close_Database(2)
                         GoTo EXIT_SUB
                     End If
 
@@ -305,6 +310,7 @@ EXIT_SUB:
                         If Data_Update_B_Sub1(frm, A011, A012, Key, LINK, M000, M001, intFlg) = False Then
                             AddLog(0, M000, M001, A011, A012, "", 1, "ct標準.mdb をバージョンアップ出来ませんでした。", "")
                             M000 = -1
+                            Close_Recordset(4) : Close_Database(2)
                             GoTo EXIT_SUB
                         Else
 
@@ -360,6 +366,7 @@ EXIT_SUB:
             End If
 
         Catch ex As Exception
+            Close_Recordset(4) : Close_Database(2)
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message)
             M000 = -1
         End Try
@@ -378,7 +385,7 @@ EXIT_SUB:
     ''' caller's Seek, because the version is read from its current row.
     ''' </summary>
     Public Function Data_Update_A_Sub1(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, _
-   ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, ByRef intCompact As Integer) As Boolean
+   ByVal Key As String, ByVal LINK As String, ByRef M000 As Integer, ByRef M001 As Integer, ByRef intCompact As Integer) As Boolean
 
         Data_Update_A_Sub1 = False
 
@@ -464,6 +471,7 @@ EXIT_SUB:
             Data_Update_A_Sub1 = True
 
         Catch ex As Exception
+            Close_Database(3) : Close_Database(4)
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message)
             M000 = -1
         End Try

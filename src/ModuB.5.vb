@@ -9,7 +9,7 @@ Imports System.ComponentModel
 
 Partial Public Module ModuB
     ' -----------------------------------------------------------------------------------------------------------------------------
-    Public Function Data_Update_B_Sub1(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, ByRef intCompact As Integer) As Boolean
+    Public Function Data_Update_B_Sub1(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByRef M000 As Integer, ByRef M001 As Integer, ByRef intCompact As Integer) As Boolean
         ' Applies the template updates for versions 36 to 38 in order. Each block runs only while
         ' the version in I000 of recordset slot 4 is below its number. Slot 2 is the target and
         ' slot 3 is CTV.mdb. Returns True only if every block finishes without an exception.
@@ -360,13 +360,14 @@ Partial Public Module ModuB
             ' result False.
             Data_Update_B_Sub1 = True
         Catch ex As Exception
+            Close_Recordset(2) : Close_Recordset(3) : Close_Database(3) : Close_Database(4)
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message)
             M000 = -1
         End Try
 
     End Function
     ' -----------------------------------------------------------------------------------------------------------------------------
-    Public Sub Data_Update_C(ByVal frm As Object, ByVal M000 As Integer, ByRef M001 As Integer)
+    Public Sub Data_Update_C(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer)
 
         ' Walks every S000 row in CTsys.mdb and runs Data_Update_C_Sub once for each T254 row.
         ' Rows of other kinds are skipped.
@@ -436,6 +437,7 @@ Partial Public Module ModuB
             OleDbConnections(1) = Nothing
 
         Catch ex As Exception
+            Close_Recordset(1) : Close_Database(1)
             ' The log uses the keys of the last T254 row handled. An error before the first T254
             ' row logs empty keys.
             AddLog(0, M000, M001, sKey1, sKey2, "", 1, "", ex.Message)

@@ -8,7 +8,7 @@ Partial Module ModuB
     ''' only when both sub-steps succeed and the new version has been stamped. A file already at 37
     ''' or later is left alone, and the function returns False.
     ''' </summary>
-    Public Function Data_Update_C_Sub(frm As Object, A011 As String, A012 As String, Key As String, LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, A11W As String) As Boolean
+    Public Function Data_Update_C_Sub(frm As Object, A011 As String, A012 As String, Key As String, LINK As String, ByRef M000 As Integer, ByRef M001 As Integer, A11W As String) As Boolean
         Dim I000 As Integer
         Dim intCompact As Integer
         Data_Update_C_Sub = False
@@ -33,6 +33,7 @@ Partial Module ModuB
                         If Recordset_Field_Value(4, "I000", False) < 26 Then
                             AddLog(0, M000, M001, A011, A012, "更新=" & Recordset_Field_Value(4, "I000", False).ToString, 1, "ctﾕｰｻﾞｰ.mdb のバージョンが古いです。", "バージョンアップ出来ません。")
                             M000 = -1
+                            Call Close_Recordset(4) : Call Close_Database(2)
                             Exit Function
                         End If
                         If Recordset_Field_Value(4, "I000", False) < I000 Then
@@ -57,11 +58,13 @@ Partial Module ModuB
                             If Data_Update_C_Sub1(frm, A011, A012, Key, LINK, M000, M001, A11W, intCompact) = False Then
                                 AddLog(0, M000, M001, A011, A012, "", 1, "ctﾕｰｻﾞｰ.mdb をバージョンアップ出来ませんでした。", "")
                                 M000 = -1
+                                Call Close_Recordset(4) : Call Close_Database(2)
                                 Exit Function
                             End If
                             If Data_Update_C_Sub2(frm, A011, A012, Key, LINK, M000, M001, A11W, intCompact) = False Then
                                 AddLog(0, M000, M001, A011, A012, "", 1, "ctﾕｰｻﾞｰ.mdb をバージョンアップ出来ませんでした。", "")
                                 M000 = -1
+                                Call Close_Recordset(4) : Call Close_Database(2)
                                 Exit Function
                             End If
                             ' The version is stamped only after both sub-steps succeed. After a
@@ -109,6 +112,7 @@ Partial Module ModuB
             End If
 
         Catch ex As Exception
+            Call Close_Recordset(4) : Call Close_Database(2)
             ' Any exception is logged with its stack trace, and the function returns False.
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
             M000 = -1
@@ -120,7 +124,7 @@ Partial Module ModuB
     ''' it. Connection 2 is the user file, connection 3 is the CTV.mdb template, and recordset 4
     ''' must still be open on the version row.
     ''' </summary>
-    Public Function Data_Update_C_Sub1(frm As Object, A011 As String, A012 As String, Key As String, LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, A11W As String, ByRef intCompact As Integer) As Boolean
+    Public Function Data_Update_C_Sub1(frm As Object, A011 As String, A012 As String, Key As String, LINK As String, ByRef M000 As Integer, ByRef M001 As Integer, A11W As String, ByRef intCompact As Integer) As Boolean
 
         Data_Update_C_Sub1 = False
         Dim tmp As String = ""
@@ -199,6 +203,8 @@ Partial Module ModuB
                                     MoveNext_Recordset(2)
                                 Loop
                             End If
+                            Call Close_Recordset(2)
+                            Recordsets(2) = Nothing
 
                             'リンクテーブルからT281を削除
                             If Len(LINK) Then
@@ -305,6 +311,7 @@ Partial Module ModuB
             Data_Update_C_Sub1 = True
 
         Catch ex As Exception
+            Call Close_Recordset(2) : Call Close_Recordset(3) : Call Close_Database(3) : Call Close_Database(4)
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
             M000 = -1
         End Try

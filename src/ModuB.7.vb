@@ -5,7 +5,7 @@ Partial Public Module ModuB
     ''' every step and nothing here changes it, so one call runs every pending step in turn. A
     ''' step that throws stops the rest, but the steps before it stay applied.
     ''' </summary>
-    Function Data_Update_C_Sub2(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByVal M000 As Integer, ByRef M001 As Integer, ByVal A11W As String, ByRef intCompact As Integer) As Boolean
+    Function Data_Update_C_Sub2(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByVal LINK As String, ByRef M000 As Integer, ByRef M001 As Integer, ByVal A11W As String, ByRef intCompact As Integer) As Boolean
 
         ' This becomes True only as the last statement of the Try block, so the function
         ' returns True only when every pending step has finished.
@@ -879,6 +879,7 @@ Partial Public Module ModuB
             Wrt_Flg = True
 
         Catch sErr As Exception
+            Call Close_Recordset(2) : Call Close_Recordset(3) : Call Close_Database(3) : Call Close_Database(4)
             ' On an exception the message and stack trace are logged with code 1, and the
             ' function returns False.
             AddLog(0, M000, M001, A011, A012, "", 1, "", sErr.Message + sErr.StackTrace)

@@ -187,7 +187,7 @@ Partial Public Module ModuB
     '------------------------------------------------------------------
     'データファイルの更新
     '------------------------------------------------------------------
-    Public Sub Data_Update_D(ByVal frm As Object, ByVal M000 As Integer, ByRef M001 As Integer)
+    Public Sub Data_Update_D(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer)
         Dim strSeekKey As String = ""       'シーク
         Dim strPath As String = ""          'オープンするパスとﾌｧｲﾙ名
         Dim strA002 As String = ""          '集計'計上
@@ -248,6 +248,7 @@ Partial Public Module ModuB
             Close_Database(1)
             OleDbConnections(1) = Nothing
         Catch ex As Exception
+            Close_Recordset(1) : Close_Database(1)
             AddLog(0, M000, M001, strJ018, strA012, "", 1, "", ex.Message & ex.StackTrace)
         End Try
     End Sub
@@ -256,7 +257,7 @@ Partial Public Module ModuB
     'データファイルの更新（実処理）
     '------------------------------------------------------------------
     Public Function Data_Update_D_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String,
-                                      ByVal M000 As Integer, ByRef M001 As Integer, ByVal A11B As String, ByVal A11C As String) As Boolean
+                                      ByRef M000 As Integer, ByRef M001 As Integer, ByVal A11B As String, ByVal A11C As String) As Boolean
         Dim Rtn As Boolean = False
         Dim targetV As Integer = 0
         ' The stored version I000 is compared with this. Versions 62 to 68 are upgraded, below 62
@@ -329,6 +330,7 @@ Exit001:
             Close_Database(2)
             OleDbConnections(2) = Nothing
         Catch ex As Exception
+            Close_Recordset(4) : Close_Database(2)
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)
             M000 = -1
         End Try

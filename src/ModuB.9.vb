@@ -15,7 +15,7 @@ Partial Module ModuB
     ''' that applied has finished. Any exception is logged and the result stays False. Nothing here
     ''' rolls back rows that earlier steps already wrote.
     ''' </summary>
-    Public Function Data_Update_D_Sub1(frm As Object, A011 As String, A012 As String, Key As String, M000 As Integer, ByRef M001 As Integer, A11B As String, A11C As String) As Boolean
+    Public Function Data_Update_D_Sub1(frm As Object, A011 As String, A012 As String, Key As String, ByRef M000 As Integer, ByRef M001 As Integer, A11B As String, A11C As String) As Boolean
         Dim D_Update_D_Sub1 As Boolean = False
         Dim dbName As String = ""
         Dim Tabel_Name As String = ""
@@ -1827,6 +1827,7 @@ Label_D_Update_D_Sub1_e0:
             D_Update_D_Sub1 = True
 
         Catch ex As Exception
+            Close_Recordset(2) : Close_Recordset(3) : Close_Database(3)
             ' The failure entry passes 1 where success entries pass 0, with the message and stack
             ' trace as the last argument.
             AddLog(0, M000, M001, A011, A012, "", 1, "", ex.Message & ex.StackTrace)

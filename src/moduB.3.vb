@@ -559,7 +559,7 @@ Partial Module ModuB
 	
 	
 	
-	Sub Data_Update_A(ByVal frm As Object, ByVal M000 As Integer, ByRef M001 As Integer)
+	Sub Data_Update_A(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer)
 		
 		Dim strBdr As String
 		Dim strPth As String
@@ -647,6 +647,7 @@ Partial Module ModuB
 			OleDbConnections(1) = Nothing
 			
 		Catch ex As Exception
+			Call Close_Recordset(1) : Call Close_Database(1)
 			
 			Call AddLog(0, M000, M001, strPth, strNam, "", 1, "", ex.Message)
 			

@@ -31,12 +31,16 @@ Public Class UpdateJobTests
     <Fact>
     Sub Data_Update_A_upgrades_a_design_document_to_26_and_compacts_it()
         Dim root As String = StartLog()
+        ' Without CTsys.mdb the job fails, and the caller learns it through the log number.
+        Dim logNo As Integer = 1
+        Data_Update_A(UpgradeForm.DefInstance, logNo, 0)
+        Assert.Equal(-1, logNo)
         Dim doc As String = root & "設計書.mdb"
         MakeDb(doc, DataTable, "INSERT INTO data VALUES ('設計書', 23)", "CREATE TABLE T041 (L000 LONG, E010 LONGTEXT); INSERT INTO T041 VALUES (1, 'x')")
         MakeSys("T000", doc, "T000")
         MakeTemplate()
         Data_Update_A(UpgradeForm.DefInstance, 1, 0)
-        Assert.Equal({"更新=24|0|ct設計書.mdb を更新しました。|", "バージョン=26|0|ct設計書.mdb を更新しました。（最適化処理が必要）|", "|0|ct設計書.mdb  最適化をしました。|"}, StopLog())
+        Assert.Equal({"|1||" & Act_Path & "CTsys.mdb OpenDatabase できません。", "更新=24|0|ct設計書.mdb を更新しました。|", "バージョン=26|0|ct設計書.mdb を更新しました。（最適化処理が必要）|", "|0|ct設計書.mdb  最適化をしました。|"}, StopLog())
         Assert.Equal(26, Version(doc, "設計書"))
         Assert.Equal({"L000"}, Rows(doc, "PRAGMA table_info(T041)").Select(Function(r) CStr(r(1))).ToArray())
         Assert.False(File.Exists(Act_Path & "temp" & Path.DirectorySeparatorChar & "temp.mdb"))
@@ -130,13 +134,22 @@ Public Class UpdateJobTests
                "INSERT INTO T400 VALUES ('工種', 1, 'old', NULL); INSERT INTO T400 VALUES ('工種', 2, 'old', NULL); INSERT INTO T400 VALUES ('単位', 1, 'keep', NULL)",
                "CREATE TABLE T430 (L000 LONG, I000 LONG, A000 TEXT(50), L001 LONG, A010 TEXT(50), A011 TEXT(50), M010 LONGTEXT); CREATE UNIQUE INDEX ""T430.Key00"" ON T430 (L000, I000, A000, L001); INSERT INTO T430 (L000, I000, A000, L001) VALUES (5, 0, 'old', 1)",
                "CREATE TABLE T436 (L000 LONG); CREATE UNIQUE INDEX ""T436.Key00"" ON T436 (L000)")
-        MakeSys("T400", other, "T400")
+        ' A second file whose T400 lacks the template's M900: its refresh fails and is not stamped.
+        Dim lacking As String = root & "その他2.mdb"
+        MakeDb(lacking, DataTable, "INSERT INTO data VALUES ('その他', 290)",
+               "CREATE TABLE T400 (A000 TEXT(50), L000 LONG, A010 TEXT(50)); CREATE UNIQUE INDEX ""T400.Key00"" ON T400 (A000, L000)")
+        MakeSys("T400", other, "T400", "T400", lacking, "T400")
         MakeTemplate("INSERT INTO T400_0 VALUES ('工種', 5, 'new', NULL)",
                      "INSERT INTO T430 (L000, I000, A000, L001, M010) VALUES (0, -1, 'ｴｲﾘｱｽ関数', 101, '文字'); INSERT INTO T436 VALUES (3)",
                      "UPDATE MSysDao SET Val = 'T430 説明' WHERE Tbl = 'T430'")
         ProcessDivision = 1
-        Data_Update_E(UpgradeForm.DefInstance, 1, 0)
-        Assert.Equal({"更新=291|0|ctその他.mdb T400 [工種]を更新しました。|", "更新=291|0|ctその他.mdb T430 T436 を更新しました。|", "バージョン=291|0|ctその他.mdb を更新しました。|"}, StopLog())
+        Dim logNo As Integer = 1
+        Data_Update_E(UpgradeForm.DefInstance, logNo, 0)
+        Dim log As List(Of String) = StopLog()
+        Assert.Equal({"更新=291|0|ctその他.mdb T400 [工種]を更新しました。|", "更新=291|0|ctその他.mdb T430 T436 を更新しました。|", "バージョン=291|0|ctその他.mdb を更新しました。|"}, log.Take(3))
+        Assert.Equal({"|1||", "|1|ctその他.mdb をバージョンアップ出来ませんでした。|"}, log.Skip(3).Select(Function(l) Left(l, InStrRev(l, "|"))))
+        Assert.Equal(-1, logNo)
+        Assert.Equal(290, Version(lacking, "その他"))
         Assert.Equal(291, Version(other, "その他"))
         Assert.Equal({"単位-1-keep", "工種-5-new"}, Rows(other, "SELECT A000 || '-' || L000 || '-' || A010 FROM T400 ORDER BY A000").Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal({"ｴｲﾘｱｽ関数-数値"}, Rows(other, "SELECT A000 || '-' || M010 FROM T430").Select(Function(r) CStr(r(0))).ToArray())

@@ -162,13 +162,18 @@ Partial Public Module ModuB
                 If Not IsDBNull(Recordset_Field_Value(In0, strFie, False)) Then
                     strFieValue = SNull(In0, strFie)
                     FlgChg = False
-                    If InStr(1, strFieValue, strBWord) > 0 Then
+                    If Len(strBWord) > 0 AndAlso InStr(1, strFieValue, strBWord) > 0 Then
                         '一つのフィールドが複数回処理の場合があります。
+                        ' As in mode 2, the replaced text is built up in strAft and the consumed
+                        ' input is cut off the front, so a replacement that contains the search word
+                        ' is not searched again.
+                        strAft = ""
                         Do Until InStr(1, strFieValue, strBWord) = 0
                             strBfr = Left(strFieValue, InStr(1, strFieValue, strBWord) - 1)
-                            strExt = Mid(strFieValue, InStr(1, strFieValue, strBWord) + Len(strBWord))
-                            strFieValue = strBfr & strAWord & strExt
+                            strFieValue = Mid(strFieValue, InStr(1, strFieValue, strBWord) + Len(strBWord))
+                            strAft = strAft & strBfr & strAWord
                         Loop
+                        strFieValue = strAft & strFieValue
                         FlgChg = True
                     End If
                     'データの更新

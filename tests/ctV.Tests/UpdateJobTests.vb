@@ -90,6 +90,19 @@ Public Class UpdateJobTests
         ' Step 34: the template's form replaces the user's under a new key, and its T282 row follows it.
         Assert.Equal({formKey("SYS", 1) & " 帳票A"}, Rows(user, "SELECT A000 || ' ' || A004 FROM T284").Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal({formKey("SYS", 1)}, Rows(user, "SELECT A000 FROM T282").Select(Function(r) CStr(r(0))).ToArray())
+        ' A formula rewrite whose new word holds the old one replaces each occurrence once; an empty
+        ' old word changes nothing.
+        OpenDatabase(2, 0, user, False, False, "")
+        OpenRecordset(2, 2, "T281", DAO.RecordsetTypeEnum.dbOpenTable)
+        MoveFirst_Recordset(2)
+        Dim rewrite As Task = Task.Run(Sub()
+                                           Data_Update_Cal(3, 2, "M020", "ﾚﾍﾞﾙ", "ﾚﾍﾞﾙ1")
+                                           Data_Update_Cal(3, 2, "M020", "", "x")
+                                       End Sub)
+        Assert.True(rewrite.Wait(10000))
+        Close_Recordset(2)
+        Close_Database(2)
+        Assert.Equal("a+階層形式印刷ﾚﾍﾞﾙ1+階層形式印刷ﾚﾍﾞﾙ1", Rows(user, "SELECT M020 FROM T281")(0)(0))
     End Sub
 
     <Fact>

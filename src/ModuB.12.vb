@@ -502,6 +502,9 @@ Proc_E1:
         Try
             If Len(strPath) > 0 Then
                 intPos = InStr(1, strPath, "\")
+                ' A network path starts with its server and share ("\\srv\share"), which cannot be
+                ' created, so the walk starts after them.
+                If Left(strPath, 2) = "\\" Then intPos = InStr(InStr(3, strPath, "\") + 1, strPath, "\")
                 Do While intPos > 0
                     strDir = Left(strPath, intPos - 1)
                     If FileSystemObject("FolderExists", strDir, "") = 0 Then

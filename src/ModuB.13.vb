@@ -251,7 +251,8 @@ Partial Public Module ModuB
                     End If
                     strMemo = Fst & strData & Lst
                 Else                                                        ' デリミタ以降なし
-                    strMemo = Fst & strData & strMoji
+                    strMemo = Fst & strData
+                    If Len(strData) <> 0 Then strMemo = strMemo & strMoji
                 End If
             Else                                                            ' 先頭にない
                 If InStr(1, msg, strMoji & strName & "=") > 0 Then          ' デリミタを含んでいる
@@ -270,7 +271,9 @@ Partial Public Module ModuB
                         End If
                         strMemo = Fst & strData & Lst
                     Else
-                        strMemo = Fst & strData & strMoji
+                        ' Fst already ends with the delimiter when the entry is removed.
+                        strMemo = Fst & strData
+                        If Len(strData) <> 0 Then strMemo = strMemo & strMoji
                     End If
                 Else                                                        ' 含まれていない
                     ' A new entry with empty data leaves the memo unchanged.

@@ -386,9 +386,10 @@ Partial Public Module ModuB
                                             str1 = strDat & vbCr
                                         End If
                                     Else
-                                        ' In folder mode str2 must end with "\", because the path
-                                        ' is built as str2 & file name with no separator. For
-                                        ' example "M C:\data\" gives "C:\data\a.mdb".
+                                        ' In folder mode the path is built as str2 & file name, so
+                                        ' a folder given without its last "\" gets one. For
+                                        ' example "M C:\data" gives "C:\data\a.mdb".
+                                        If Not Right(str2, 1) = "\" Then str2 = str2 & "\"
                                         strDat = Dir(str2 & "*.mdb")
                                         Do While Len(strDat) > 0
                                             str1 = str1 & strDat & vbCr : dmyI2 = dmyI2 + 1

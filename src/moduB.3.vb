@@ -215,9 +215,10 @@ Partial Module ModuB
 				
 				If DiskFreeSpace(strDir) > FileLen(strSor) Then
 					
-					Call CopyFile(strSor, strDir & "\" & strFnm, True)
-					
-					Call AddLog(0, M000, M001, strSor, strDir & "\" & strFnm, "", 0, "バージョンアップのためファイルをバックアップしました。", "")
+					' Only a copy that was made is logged; CopyFile reports a failure itself.
+					If CopyFile(strSor, strDir & "\" & strFnm, True) Then
+						Call AddLog(0, M000, M001, strSor, strDir & "\" & strFnm, "", 0, "バージョンアップのためファイルをバックアップしました。", "")
+					End If
 				Else
 					
 					Beep()

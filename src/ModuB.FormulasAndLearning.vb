@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports DAO
-Imports Microsoft.VisualBasic.Compatibility
 Partial Public Module ModuB
 
 #Region "更新処理"

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports Newtonsoft.Json
 Imports H2.Sekisan
 
 Partial Module ModuB

@@ -1,10 +1,4 @@
-Imports H2.Colors
-Imports H2.Convert
-Imports H2.DateTime
-Imports H2.Reflection
 Imports H2.Sekisan
-Imports H2.Sekisan.Settings
-Imports H2.VB6.Collections
 Imports System.ComponentModel
 
 Partial Public Module ModuB

@@ -407,12 +407,12 @@ EXIT_SUB:
                 ' Only the T041 table is touched, and only when it exists in the design-document
                 ' database.
                 For Each t2Rs In Database_TableDefs(2)
-                    Select Case t2Rs.TABME_NAME
+                    Select Case t2Rs.TABLE_NAME
                         Case "T041"
 
                             'FieldsのE010(文字列（長いテキスト)を削除
 
-                            For Each t3Fields As DAO.Field In DaoAccess.TableDefs_Fields(3, t2Rs.TABME_NAME)
+                            For Each t3Fields As DAO.Field In DaoAccess.TableDefs_Fields(3, t2Rs.TABLE_NAME)
 
                                 Select Case t3Fields.Name
 
@@ -420,10 +420,10 @@ EXIT_SUB:
                                     ' T041 definition in CTV.mdb lists a field of that name.
                                     Case "E010"  '>=23で追加
 
-                                        For Each t2Fields As DAO.Field In DaoAccess.TableDefs_Fields(2, t2Rs.TABME_NAME)
+                                        For Each t2Fields As DAO.Field In DaoAccess.TableDefs_Fields(2, t2Rs.TABLE_NAME)
 
                                             If t2Fields.Name = t3Fields.Name Then
-                                                Delete_Fields(2, t2Rs.TABME_NAME, t2Fields.Name)
+                                                Delete_Fields(2, t2Rs.TABLE_NAME, t2Fields.Name)
                                             End If
 
                                         Next
@@ -440,8 +440,8 @@ EXIT_SUB:
                                 OleDbConnections(4) = OpenDatabase(4, 0, LINK, False, False, ";PWD=<LINK_PASSWORD>;")
 
                                 For Each iLink In Database_TableDefs(4)
-                                    If iLink.TABME_NAME = "C041" Or iLink.TABME_NAME = "U041" Then
-                                        Delete_TableDef(4, iLink.TABME_NAME)
+                                    If iLink.TABLE_NAME = "C041" Or iLink.TABLE_NAME = "U041" Then
+                                        Delete_TableDef(4, iLink.TABLE_NAME)
                                     End If
                                 Next
                                 Close_Database(4)

@@ -17,7 +17,7 @@ Partial Module ModuB
     Public Function Data_Update_D_Sub1(frm As Object, A011 As String, A012 As String, Key As String, ByRef M000 As Integer, ByRef M001 As Integer, A11B As String, A11C As String) As Boolean
         Dim D_Update_D_Sub1 As Boolean = False
         Dim dbName As String = ""
-        Dim Tabel_Name As String = ""
+        Dim Table_Name As String = ""
         Dim L000 As Integer = 0
         Dim I000 As Integer = 0
         Dim A001 As String = ""
@@ -49,8 +49,8 @@ Partial Module ModuB
                 ' The tables of database 2 are scanned only to find T330. If it is absent nothing
                 ' changes, but the step is still logged below.
                 For Each tdf As DAO.TableDef In DaoAccess.TableDefs(2)
-                    Tabel_Name = tdf.Name
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.Name
+                    If Table_Name = "T330" Then
                         ' frm is late bound under Option Strict Off and must expose _Label_1.
                         ' Otherwise a MissingMemberException ends the upgrade through the Catch.
                         ' Refresh repaints at once, because the loop holds the UI thread.
@@ -346,8 +346,8 @@ Partial Module ModuB
                 dbName = App_Path & "CTV.mdb"
                 OleDbConnections(3) = OpenDatabase(3, 0, dbName, False, False, ";PWD=YOUR_DB_PASSWORD;")
                 For Each tdf As DAO.TableDef In DaoAccess.TableDefs(2)
-                    Tabel_Name = tdf.Name
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.Name
+                    If Table_Name = "T330" Then
                         frm._Label_1.Text = "初期値 更新中"
                         frm._Label_1.Refresh()
 
@@ -450,8 +450,8 @@ Partial Module ModuB
                 dbName = App_Path & "CTV.mdb"
                 OleDbConnections(3) = OpenDatabase(3, 0, dbName, False, False, ";PWD=YOUR_DB_PASSWORD;")
                 For Each tdf As DAO.TableDef In DaoAccess.TableDefs(2)
-                    Tabel_Name = tdf.Name
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.Name
+                    If Table_Name = "T330" Then
                         frm._Label_1.Text = "初期値 更新中"
                         frm._Label_1.Refresh()
 
@@ -765,13 +765,13 @@ Label_D_Update_D_Sub1_e0:
                         If Add_Adapter_Flag = True Then
                             A001 = "E200"
                             I000 = -1
-                            ' Tabel_Name is reused as the A001 key value for this row.
-                            Tabel_Name = "VSE.1.Width"
+                            ' Table_Name is reused as the A001 key value for this row.
+                            Table_Name = "VSE.1.Width"
                             ' The fixed width is set at every level that has the row. Levels
                             ' without it get no new row.
                             For L000 = 0 To 2
 
-                                Seek_Recordset(2, "=", L000, A001, I000, Tabel_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                 If Not Recordset_NoMatch(2, False) Then
                                     Edit_Recordset(2, 0, 0, "")
                                     Recordset_Field_Value(2, "M010", False) = "1950"
@@ -1445,8 +1445,8 @@ Label_D_Update_D_Sub1_e0:
             If Recordset_Field_Value(4, "I000", False) < 67 Then
 
                 For Each tdf As DAO.TableDef In DaoAccess.TableDefs(2)
-                    Tabel_Name = tdf.Name
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.Name
+                    If Table_Name = "T330" Then
                         frm._Label_1.Text = "初期値、設定値 更新中"
                         frm._Label_1.Refresh()
 
@@ -1679,14 +1679,14 @@ Label_D_Update_D_Sub1_e0:
             End If
             If Recordset_Field_Value(4, "I000", False) < 68 Then
                 ' This step lists tables through Database_TableDefs and Models.dbTableDef rather
-                ' than DAO. The table name member is spelled TABME_NAME.
+                ' than DAO. The table name member is spelled TABLE_NAME.
                 For Each tdf As Models.dbTableDef In Database_TableDefs(2)
-                    Tabel_Name = tdf.TABME_NAME
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.TABLE_NAME
+                    If Table_Name = "T330" Then
                         frm._Label_1.Text = "初期値、設定値 更新中"
                         frm._Label_1.Refresh()
 
-                        Recordsets(2) = OpenRecordset(2, 2, tdf.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                        Recordsets(2) = OpenRecordset(2, 2, tdf.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                         Recordset_Index(2, 0) = "Key00"
 
                         ' Only ProcessDivision 19 changes data here. For any other division the
@@ -1725,21 +1725,21 @@ Label_D_Update_D_Sub1_e0:
 
             If Recordset_Field_Value(4, "I000", False) < 69 Then
                 For Each tdf As Models.dbTableDef In Database_TableDefs(2)
-                    Tabel_Name = tdf.TABME_NAME
-                    If Tabel_Name = "T330" Then
+                    Table_Name = tdf.TABLE_NAME
+                    If Table_Name = "T330" Then
                         frm._Label_1.Text = "初期値、設定値 更新中"
                         frm._Label_1.Refresh()
 
-                        Recordsets(2) = OpenRecordset(2, 2, tdf.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                        Recordsets(2) = OpenRecordset(2, 2, tdf.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                         Recordset_Index(2, 0) = "Key00"
                         ' Only a "学習" key runs this part. It reads the level-2 INI row whose A001
-                        ' is held in Tabel_Name, here used as a key value and not a table name.
+                        ' is held in Table_Name, here used as a key value and not a table name.
                         If Key = "学習" Then
                             L000 = 2
                             A001 = "INI"
                             I000 = -1
-                            Tabel_Name = "パラメータセンタ設定"
-                            Seek_Recordset(2, "=", L000, A001, I000, Tabel_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                            Table_Name = "パラメータセンタ設定"
+                            Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             If Not Recordset_NoMatch(2, False) Then
                                 dtBegin = SNull(2, "M010")
                                 ' Under Option Strict Off, a non-zero Len counts as True. An empty
@@ -1750,7 +1750,7 @@ Label_D_Update_D_Sub1_e0:
                                     ' stays "". The loop changes L000, which is why the code below
                                     ' sets it back to 2.
                                     For L000 = 1 To 0 Step -1
-                                        Seek_Recordset(2, "=", L000, A001, I000, Tabel_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                        Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                         If Not Recordset_NoMatch(2, False) Then
                                             dtEnd = SNull(2, "M010")
                                             Exit For
@@ -1778,7 +1778,7 @@ Label_D_Update_D_Sub1_e0:
                                 ' values.
                                 If taiKohosei = True Then
                                     L000 = 2
-                                    Seek_Recordset(2, "=", L000, A001, I000, Tabel_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                    Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                     If Not Recordset_NoMatch(2, False) Then
                                         Edit_Recordset(2, 0, 0, "")
                                         Recordset_Field_Value(2, "M010", False) = dtBegin
@@ -1801,10 +1801,10 @@ Label_D_Update_D_Sub1_e0:
                                 For L000 = 0 To 2
 
                                     For s1 = 1 To 9
-                                        Tabel_Name = Choose(s1, "体系", "内訳", "特単", "特基", "特損", "標単", "機械", "標基", "標損") & "Format"
+                                        Table_Name = Choose(s1, "体系", "内訳", "特単", "特基", "特損", "標単", "機械", "標基", "標損") & "Format"
 
                                         s2 = Choose(s1, "0#号明細書", "内訳表000#号", "00#号単価表", "特基礎000#号", "特損料000#号", "00#号代価表", "00#号単価表", "", "標損料000#号")
-                                        Seek_Recordset(2, "=", L000, A001, I000, Tabel_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                        Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                         If Not Recordset_NoMatch(2, False) Then
                                             Edit_Recordset(2, 0, 0, "")
                                             Recordset_Field_Value(2, "M010", False) = s2

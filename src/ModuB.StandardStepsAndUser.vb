@@ -30,10 +30,10 @@ Partial Public Module ModuB
                 ' log line below is still written.
                 For Each objTableDef As Models.dbTableDef In Database_TableDefs(2)
 
-                    Select Case objTableDef.TABME_NAME
+                    Select Case objTableDef.TABLE_NAME
                         Case "T176"
 
-                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(2, 0) = "Key00"
 
                             For xKey = 0 To 2
@@ -62,9 +62,9 @@ Partial Public Module ModuB
                             ' reloads from T176_0.
                             Select Case ProcessDivision
                                 Case 1
-                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABME_NAME & "_1", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABLE_NAME & "_1", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Case Else
-                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABME_NAME & "_0", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABLE_NAME & "_0", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             End Select
 
                             Recordset_Index(3, 0) = "Key00"
@@ -170,9 +170,9 @@ Partial Public Module ModuB
                                 For Each objLinkTableDef As Models.dbTableDef In Database_TableDefs(4)
                                     ' Mid drops the first character. With "T182" this removes the
                                     ' linked tables "C182" and "U182" from the LINK database.
-                                    If objLinkTableDef.TABME_NAME = "C" & Mid(sNAME, 2) Or
-                                        objLinkTableDef.TABME_NAME = "U" & Mid(sNAME, 2) Then
-                                        Delete_TableDef(4, objLinkTableDef.TABME_NAME)
+                                    If objLinkTableDef.TABLE_NAME = "C" & Mid(sNAME, 2) Or
+                                        objLinkTableDef.TABLE_NAME = "U" & Mid(sNAME, 2) Then
+                                        Delete_TableDef(4, objLinkTableDef.TABLE_NAME)
                                     End If
                                 Next
 
@@ -201,10 +201,10 @@ Partial Public Module ModuB
 
                 For Each objTableDef As Models.dbTableDef In Database_TableDefs(2)
 
-                    Select Case objTableDef.TABME_NAME
+                    Select Case objTableDef.TABLE_NAME
                         Case "T176"
 
-                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(2, 0) = "Key00"
                             ' Unlike the version-36 pass, this pass replaces only rows with L000 =
                             ' 0. The source rows are filtered by the same key and L001 limit.
@@ -227,9 +227,9 @@ Partial Public Module ModuB
 
                             Select Case ProcessDivision
                                 Case 1
-                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABME_NAME & "_1", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABLE_NAME & "_1", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Case Else
-                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABME_NAME & "_0", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABLE_NAME & "_0", DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             End Select
 
                             Recordset_Index(3, 0) = "Key00"
@@ -282,10 +282,10 @@ Partial Public Module ModuB
                 OleDbConnections(3) = OpenDatabase(3, 0, sDBFILE, False, False, ";PWD=UPDATE_DB_PASSWORD;")
                 For Each objTableDef As Models.dbTableDef In Database_TableDefs(2)
 
-                    Select Case objTableDef.TABME_NAME
+                    Select Case objTableDef.TABLE_NAME
                         Case "T146"
 
-                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(2) = OpenRecordset(2, 2, objTableDef.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(2, 0) = "Key00"
                             ' T146 uses key 2, and its source table in CTV.mdb has the same name,
                             ' with no _0 or _1 suffix.
@@ -306,7 +306,7 @@ Partial Public Module ModuB
                                 Loop
                             End If
 
-                            Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(3) = OpenRecordset(3, 3, objTableDef.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
 
                             Recordset_Index(3, 0) = "Key00"
                             Seek_Recordset(3, ">", xKey, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

@@ -145,9 +145,9 @@ Partial Module ModuB
                 OleDbConnections(3) = OpenDatabase(3, 0, tmp, False, False, ";PWD=<UPDATE_PASSWORD>;")
 
                 For Each td As Models.dbTableDef In Database_TableDefs(2)
-                    Select Case td.TABME_NAME
+                    Select Case td.TABLE_NAME
                         Case "T276"
-                            Recordsets(2) = OpenRecordset(2, 2, td.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(2) = OpenRecordset(2, 2, td.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(2, 0) = "Key00"
                             intPage = 0
                             Do
@@ -167,7 +167,7 @@ Partial Module ModuB
                                 intPage = intPage + 1
                             Loop Until intPage > 1
 
-                            Recordsets(3) = OpenRecordset(3, 3, td.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(3) = OpenRecordset(3, 3, td.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(3, 0) = "Key00"
 
                             If MoveFirst_Recordset(3) = False Then
@@ -190,7 +190,7 @@ Partial Module ModuB
                             Recordsets(3) = Nothing
                             Exit Select
                         Case "T281"
-                            Recordsets(2) = OpenRecordset(2, 2, td.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                            Recordsets(2) = OpenRecordset(2, 2, td.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                             Recordset_Index(2, 0) = "Key00"
 
                             If MoveFirst_Recordset(2) = False Then
@@ -210,8 +210,8 @@ Partial Module ModuB
                             If Len(LINK) Then
                                 OleDbConnections(4) = OpenDatabase(4, 0, LINK, False, False, ";PWD=<LINK_PASSWORD>;")
                                 For Each tsDefa As Models.dbTableDef In Database_TableDefs(4)
-                                    If tsDefa.TABME_NAME = "C281" Or tsDefa.TABME_NAME = "U281" Then
-                                        Delete_TableDef(4, tsDefa.TABME_NAME)
+                                    If tsDefa.TABLE_NAME = "C281" Or tsDefa.TABLE_NAME = "U281" Then
+                                        Delete_TableDef(4, tsDefa.TABLE_NAME)
 
                                     End If
                                 Next tsDefa
@@ -238,8 +238,8 @@ Partial Module ModuB
                 OleDbConnections(3) = OpenDatabase(3, 0, tmp, False, False, ";PWD=<UPDATE_PASSWORD>;")
 
                 For Each td As Models.dbTableDef In Database_TableDefs(2)
-                    If td.TABME_NAME = "T214" OrElse td.TABME_NAME = "T224" Then
-                        Recordsets(2) = OpenRecordset(2, 2, td.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                    If td.TABLE_NAME = "T214" OrElse td.TABLE_NAME = "T224" Then
+                        Recordsets(2) = OpenRecordset(2, 2, td.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                         Recordset_Index(2, 0) = "Key00"
 
                         If MoveFirst_Recordset(2) = False Then
@@ -284,8 +284,8 @@ Partial Module ModuB
                 frm._Label_1.Refresh()
 
                 For Each td As Models.dbTableDef In Database_TableDefs(2)
-                    If td.TABME_NAME = "T231" Then
-                        Recordsets(2) = OpenRecordset(2, 2, td.TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                    If td.TABLE_NAME = "T231" Then
+                        Recordsets(2) = OpenRecordset(2, 2, td.TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                         Recordset_Index(2, 0) = "Key00"
                         If MoveFirst_Recordset(2) = False Then
                             Do Until Recordset_EOF(2)

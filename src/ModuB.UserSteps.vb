@@ -226,8 +226,8 @@ Partial Public Module ModuB
                                         ' This removes the linked tables named after
                                         ' strTBLName with its first letter replaced by C or U;
                                         ' for T214 these are C214 and U214.
-                                        If .TABME_NAME = "C" & Mid(strTBLName, 2) Or .TABME_NAME = "U" & Mid(strTBLName, 2) Then
-                                            Call Delete_TableDef(4, .TABME_NAME)
+                                        If .TABLE_NAME = "C" & Mid(strTBLName, 2) Or .TABLE_NAME = "U" & Mid(strTBLName, 2) Then
+                                            Call Delete_TableDef(4, .TABLE_NAME)
                                         End If
                                     End With
                                 Next
@@ -286,8 +286,8 @@ Partial Public Module ModuB
                                 For Each Database_TableDef As Models.dbTableDef In Database_TableDefs(4)
 
                                     With Database_TableDef
-                                        If .TABME_NAME = "C" & Mid(strTBLName, 2) Or .TABME_NAME = "U" & Mid(strTBLName, 2) Then
-                                            Call Delete_TableDef(4, .TABME_NAME)
+                                        If .TABLE_NAME = "C" & Mid(strTBLName, 2) Or .TABLE_NAME = "U" & Mid(strTBLName, 2) Then
+                                            Call Delete_TableDef(4, .TABLE_NAME)
                                         End If
                                     End With
                                 Next
@@ -348,15 +348,15 @@ Partial Public Module ModuB
 
                     For Each lst_DatabaseTDef2 As Models.dbTableDef In Database_TableDefs(2)
                         With lst_DatabaseTDef2
-                            Select Case .TABME_NAME
+                            Select Case .TABLE_NAME
                                 Case "T284"
                                     frm._Label_1.Text = "部材集計帳票フォーム 更新中"
                                     frm._Label_1.Refresh()
 
-                                    Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(2) = OpenRecordset(2, 2, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(2, 0) = "Key00"
 
-                                    Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(3, 0) = "Key00"
 
                                     ' For ProcessDivision 3, 9 and 15, T284 is left unchanged;
@@ -477,14 +477,14 @@ Partial Public Module ModuB
 
                     For Each lst_DatabaseTDef2 As Models.dbTableDef In Database_TableDefs(2)
                         With lst_DatabaseTDef2
-                            Select Case .TABME_NAME
+                            Select Case .TABLE_NAME
                                 Case "T282"
                                     frm._Label_1.Text = "部材集計帳票フォーム 更新中"
                                     frm._Label_1.Refresh()
 
-                                    Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(2) = OpenRecordset(2, 2, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(2, 0) = "Key00"
-                                    Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                    Recordsets(3) = OpenRecordset(3, 3, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                     Recordset_Index(3, 0) = "Key00"
 
                                     Select Case ProcessDivision
@@ -605,11 +605,11 @@ Partial Public Module ModuB
 
                 For Each lst_DatabaseTDef2 As Models.dbTableDef In Database_TableDefs(2)
                     With lst_DatabaseTDef2
-                        Select Case .TABME_NAME
+                        Select Case .TABLE_NAME
                             Case "T276"
 
                                 ' 使用キーセット
-                                Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(2) = OpenRecordset(2, 2, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(2, 0) = "Key00"
 
                                 ' T276 テーブルに更新
@@ -630,7 +630,7 @@ Partial Public Module ModuB
                                 Next
 
                                 ' 使用キーセット
-                                Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(3) = OpenRecordset(3, 3, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(3, 0) = "Key00"
 
                                 If MoveFirst_Recordset(3) = False Then
@@ -726,8 +726,8 @@ Partial Public Module ModuB
                                 For Each Database_TableDef As Models.dbTableDef In Database_TableDefs(4)
 
                                     With Database_TableDef
-                                        If .TABME_NAME = "C" & Mid(strTBLName, 2) Or .TABME_NAME = "U" & Mid(strTBLName, 2) Then
-                                            Call Delete_TableDef(4, .TABME_NAME)
+                                        If .TABLE_NAME = "C" & Mid(strTBLName, 2) Or .TABLE_NAME = "U" & Mid(strTBLName, 2) Then
+                                            Call Delete_TableDef(4, .TABLE_NAME)
                                         End If
                                     End With
                                 Next
@@ -760,11 +760,11 @@ Partial Public Module ModuB
 
                 For Each lst_DatabaseTDef2 As Models.dbTableDef In Database_TableDefs(2)
                     With lst_DatabaseTDef2
-                        Select Case .TABME_NAME
+                        Select Case .TABLE_NAME
                             Case "T276"
 
                                 ' 使用キーセット
-                                Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(2) = OpenRecordset(2, 2, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(2, 0) = "Key00"
 
                                 ' T276 テーブルに更新
@@ -783,7 +783,7 @@ Partial Public Module ModuB
                                 End If
 
                                 ' 使用キーセット
-                                Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(3) = OpenRecordset(3, 3, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(3, 0) = "Key00"
 
                                 Call Seek_Recordset(3, ">", L000, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -836,14 +836,14 @@ Partial Public Module ModuB
                 OleDbConnections(3) = OpenDatabase(3, 0, mdlname, False, False, ";PWD=" & "<UPDATE_DB_PASSWORD>" & ";")
                 For Each th_tbl As Models.dbTableDef In Database_TableDefs(2)
                     With th_tbl
-                        Select Case .TABME_NAME
+                        Select Case .TABLE_NAME
                             Case "T216"
 
                                 ' 使用キーセット
-                                Recordsets(2) = OpenRecordset(2, 2, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(2) = OpenRecordset(2, 2, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(2, 0) = "Key00"
 
-                                Recordsets(3) = OpenRecordset(3, 3, .TABME_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
+                                Recordsets(3) = OpenRecordset(3, 3, .TABLE_NAME, DAO.RecordsetTypeEnum.dbOpenTable, Nothing, 0)
                                 Recordset_Index(3, 0) = "Key00"
 
                                 Call Seek_Recordset(3, "=", 0, 9, (New DateTime(1997, 1, 1, 0, 0, 0, 0)), (New DateTime(2099, 12, 31, 0, 0, 0, 0)), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)

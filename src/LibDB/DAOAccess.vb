@@ -71,7 +71,7 @@ Namespace LibDB
 
         Public ReadOnly Property Database_TableDefs(ByVal intDatabase As Integer) As List(Of Models.dbTableDef)
             Get
-                Return TableDefs(intDatabase).Select(Function(t) New Models.dbTableDef With {.TABME_NAME = t.Name}).ToList()
+                Return TableDefs(intDatabase).Select(Function(t) New Models.dbTableDef With {.TABLE_NAME = t.Name}).ToList()
             End Get
         End Property
 

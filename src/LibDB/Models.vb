@@ -4,7 +4,7 @@ Namespace LibDB.Models
     ''' One table of a database as Database_TableDefs lists it.
     ''' </summary>
     Public Class dbTableDef
-        Public Property TABME_NAME As String
+        Public Property TABLE_NAME As String
     End Class
 
 End Namespace

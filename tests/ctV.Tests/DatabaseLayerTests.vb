@@ -183,7 +183,7 @@ Public Class DatabaseLayerTests
         OpenDatabase(2, 0, file, False, False, ";PWD=secret;")
         OpenDatabase(3, 0, other, False, False, ";PWD=anything;")
         Assert.ThrowsAny(Of Exception)(Sub() OpenDatabase(4, 0, other & ".none", False, False, ""))
-        Assert.Equal({"data"}, Database_TableDefs(2).Select(Function(t) t.TABME_NAME).ToArray())
+        Assert.Equal({"data"}, Database_TableDefs(2).Select(Function(t) t.TABLE_NAME).ToArray())
         Close_Database(2)
         Close_Database(3)
     End Sub
@@ -216,7 +216,7 @@ Public Class DatabaseLayerTests
         Assert.Equal(26L, Rows(Path.Combine(dir, "temp", "d.mdb"), "SELECT I000 FROM data")(0)(0))
         Assert.ThrowsAny(Of Exception)(Sub() OpenDatabase(2, 0, dir & "temp\d.mdb", False, False, ""))
         OpenDatabase(2, 0, dir & "temp\d.mdb", False, False, ";PWD=pw")
-        Assert.Equal({"data"}, Database_TableDefs(2).Select(Function(t) t.TABME_NAME).ToArray())
+        Assert.Equal({"data"}, Database_TableDefs(2).Select(Function(t) t.TABLE_NAME).ToArray())
         Close_Database(2)
         File.WriteAllText(dir & "e.mdb", "")
         CompactDatabase(dir & "s.mdb", dir & "e.mdb", Nothing, Nothing, ";PWD=pw")

@@ -22,9 +22,6 @@ Partial Module ModuB
 
         Dim strPath As String = ""
 
-        Dim dtA10 As Date
-        Dim dtB10 As Date
-
         Dim blnOptimization As Boolean = False
 
         Try

@@ -25,9 +25,6 @@ Partial Module ModuB
         Dim s3 As String = ""
         Dim L001 As Integer = 0
         Dim s2 As String = ""
-        Dim D23 As DateTime = Nothing
-        Dim D31 As DateTime = Nothing
-        Dim D32 As DateTime = Nothing
 
         Dim dtBegin As String = ""
         Dim dtEnd As String = ""

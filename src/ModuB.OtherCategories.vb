@@ -15,7 +15,6 @@ Partial Module ModuB
 		Dim fn_return_value As Boolean
 		Dim Newpath As String
 		Dim Longpath As String
-		Dim RecordCount As Integer
 		Dim SQL_Text As String
 		Dim Msg1 As String
 		Dim Msg2 As String
@@ -28,7 +27,6 @@ Partial Module ModuB
         Msg1 = ""
         Msg2 = ""
         Msg3 = ""
-        RecordCount = 0
 
         Try
             'ﾕｰｻﾞｰ集計区分

@@ -15,8 +15,6 @@ Partial Module ModuB
 
         I000 = 37
         Dim strDBN As String = ""
-        Dim temp As Date = New Date
-        Dim temp2 As Date = New Date
         intCompact = 0
 
         Try
@@ -129,8 +127,6 @@ Partial Module ModuB
         Data_Update_C_Sub1 = False
         Dim tmp As String = ""
         Dim strKey As String = ""
-        Dim temp As Date = New Date
-        Dim temp2 As Date = New Date
         Dim intPage As Integer = 0
 
         Try

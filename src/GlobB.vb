@@ -54,9 +54,7 @@ Public Module GlobB
    Optional ByVal objOptions As Boolean = False, _
    Optional ByVal objReadOnly As Boolean = False, _
    Optional ByVal objConnect As String = Nothing) As Data.OleDb.OleDbConnection
-        Dim db As Data.OleDb.OleDbConnection
         Try
-            db = Nothing
             ' The connection is kept by DaoAccess under the intDatabase slot, and later calls
             ' address it by that number. This function leaves its own return value as Nothing.
             ' MdwName and the general user credentials are read at call time, so MdwName must be
@@ -69,7 +67,7 @@ Public Module GlobB
             ' CreateDatabase, which only show a message.
             Throw
         End Try
-        Return db
+        Return Nothing
     End Function 'OpenDatabase()
     Public Sub Close_Database(ByVal intDatabase As Integer)
         Try
@@ -114,8 +112,7 @@ Public Module GlobB
     End Sub
     Public ReadOnly Property Database_TableDefs(ByVal intDatabase As Integer) As List(Of Models.dbTableDef)
         Get
-            Dim ret As List(Of Models.dbTableDef) = DaoAccess.Database_TableDefs(intDatabase)
-            Return ret
+            Return DaoAccess.Database_TableDefs(intDatabase)
         End Get
     End Property
     Public Sub Delete_TableDef(ByVal intDatabase As Integer, ByVal strTable As String)
@@ -131,13 +128,12 @@ Public Module GlobB
        Optional ByVal objOptions As Object = Nothing, _
        Optional ByVal objLockEdit As Integer = Nothing) As DAO.Recordset
 
-        Dim rs As DAO.Recordset = Nothing
         ' A failure shows a dialog and does not throw. The caller continues and must work through
         ' the intRecordset slot, because the returned object is Nothing.
         If Not DaoAccess.OpenRecordset(intRecordset, intDatabase, strRecordset, objType, objOptions, objLockEdit) Then
             MessageBox.Show(strRecordset & " OpenRecordset できません。", "確認", MessageBoxButtons.OK)
         End If
-        Return rs
+        Return Nothing
     End Function
 
 
@@ -156,8 +152,7 @@ Public Module GlobB
     End Sub
     Public Property Recordset_Fields_Size(ByVal intRecordset As Integer, strField As String) As Integer
         Get
-            Dim val As Integer = DaoAccess.Recordset_Fields_Size(intRecordset, strField)
-            Return val
+            Return DaoAccess.Recordset_Fields_Size(intRecordset, strField)
         End Get
         Set(value As Integer)
             ' Assignments are discarded, because field size is read-only through this module.
@@ -250,8 +245,7 @@ Public Module GlobB
       Optional ByVal intIndexField As Integer = 0) As String
         Get
             ' The index name is held per recordset slot. Set it before calling Seek_Recordset.
-            Dim val As String = DaoAccess.Recordset_Index(intRecordset)
-            Return val
+            Return DaoAccess.Recordset_Index(intRecordset)
         End Get
         Set(value As String)
             DaoAccess.Recordset_Index(intRecordset) = value
@@ -259,16 +253,13 @@ Public Module GlobB
     End Property
     Public ReadOnly Property Recordset_EOF(ByVal intRecordset As Integer) As Boolean
         Get
-            ' The result from DaoAccess is converted with Convert.ToBoolean, so a non-Boolean
-            ' value must convert cleanly or this property throws.
-            Recordset_EOF = Convert.ToBoolean(DaoAccess.Recordset_EOF(intRecordset))
+            Recordset_EOF = DaoAccess.Recordset_EOF(intRecordset)
         End Get
     End Property
     Public ReadOnly Property Recordset_NoMatch(ByVal intRecordset As Integer, _
        Optional ByVal SQL_Dataset As Boolean = False) As Boolean
         Get
-            Dim val As Boolean = Convert.ToBoolean(DaoAccess.Recordset_NoMatch(intRecordset))
-            Return val
+            Return DaoAccess.Recordset_NoMatch(intRecordset)
         End Get
     End Property
     Public Function MoveFirst_Recordset(ByVal intRecordset As Integer) As Boolean
@@ -329,7 +320,7 @@ Public Module GlobB
     End Sub
     Public ReadOnly Property Recordset_Updatable(ByVal intRecordset As Integer) As Boolean
         Get
-            Recordset_Updatable = Convert.ToBoolean(DaoAccess.Recordset_Updatable(intRecordset))
+            Recordset_Updatable = DaoAccess.Recordset_Updatable(intRecordset)
         End Get
     End Property
     Public Sub Update_Recordset(ByVal intRecordset As Integer, _
@@ -342,7 +333,7 @@ Public Module GlobB
             If DaoAccess.Recordset_Updatable(intRecordset) = True Then
                 DaoAccess.Update_Recordset(intRecordset, 1, False)
             Else
-                Erc = IIf(True, -1, 0)
+                Erc = -1
             End If
         Catch ex As Exception
             If Erc = 0 Then Erc = Err.Number
@@ -361,13 +352,12 @@ Public Module GlobB
     End Sub
     Public Function CreateDatabase(ByVal intDatabase As Integer, ByVal intWorkspace As Integer, ByVal strDatabase As String, _
     ByVal strConnect As String, Optional ByVal objOption As Object = Nothing)
-        Dim db As Object = Nothing
         ' As with OpenRecordset, failure is reported only by a dialog. The returned object is
         ' always Nothing.
         If Not DaoAccess.CreateDatabase(intDatabase, intWorkspace, strDatabase, strConnect, objOption) Then
             MessageBox.Show(strDatabase & " CreateDatabase できません。", "確認", MessageBoxButtons.OK)
         End If
-        Return db
+        Return Nothing
     End Function 'CreateDatabase()
     Public Function Execute_Database(ByVal intDatabase As Integer, ByRef strQuery As String, _
     Optional ByVal objOptions As Object = Nothing) As Boolean
@@ -416,9 +406,7 @@ Public Module GlobB
     End Sub
     Public ReadOnly Property Database_Containers(ByVal intDatabase As Integer) As DAO.Containers
         Get
-            Dim val As DAO.Containers = Nothing
-            val = DaoAccess.Database_Containers(intDatabase)
-            Return val
+            Return DaoAccess.Database_Containers(intDatabase)
         End Get
     End Property
     Public Sub Seek_Recordset(ByVal intRecordset As Integer, _
@@ -452,13 +440,13 @@ Public Module GlobB
                     Case "A", "E", "M"
                         SNull = ""
                     Case "B", "C", "I", "L", "S", "O"
-                        SNull = CInt(0)
+                        SNull = 0
                     Case "D"
                         ' The text depends on the current day, so repeated reads of the same null
                         ' field can differ across midnight.
                         SNull = Today.ToString("yyyy/MM/dd")
                     Case "Y"
-                        SNull = CInt(0)
+                        SNull = 0
                     Case Else
                         Program_Check("予期しない select 文です。[ctuglob.bas] 1 (snull) left$(txt, 1) = " & Left$(txt, 1))
                 End Select
@@ -508,9 +496,7 @@ Public Module GlobB
     Private Declare Function SHSetValue Lib "SHLWAPI.DLL" Alias "SHSetValueA" (ByVal hKey As Integer, ByVal pszSubKey As String, ByVal pszValue As String, ByVal dwType As Integer, ByRef pvData As Object, ByVal cbData As Integer) As Integer
     Public Property SystemDB() As String
         Get
-            Dim ret As String = ""
-            ret = Convert.ToString(DaoAccess.SystemDB)
-            Return ret
+            Return DaoAccess.SystemDB
         End Get
         Set(ByVal Value As String)
             DaoAccess.SystemDB = Value

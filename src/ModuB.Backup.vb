@@ -109,8 +109,6 @@ Partial Module ModuB
 		Dim strFnm As String
 		Dim strDir As String
 		
-		strTxt = ""
-		
 		strTxt = App_Path & "CTV.DAT"
 		
 		
@@ -252,7 +250,7 @@ Partial Module ModuB
 						
 						Select Case strMode
 							Case "data"
-								.Filter = Convert.ToString(.Filter) & "|データ ファイル (*.mdc)|*.mdc"
+								.Filter = .Filter & "|データ ファイル (*.mdc)|*.mdc"
 						End Select
 						
 						
@@ -260,7 +258,7 @@ Partial Module ModuB
 						
 						If .ShowDialog() = DialogResult.OK Then
 							
-							strFnm = Convert.ToString(.FileName)
+							strFnm = .FileName
 							
 							If Len(strFnm) Then
 								
@@ -531,9 +529,6 @@ Partial Module ModuB
 	Function Lenstr(ByVal strTxt As String, ByVal intLen As Integer, ByRef lngErc As Integer, ByVal intDsp As Integer, ByRef strMsg As String) As String
 		
 		Dim strRet As String
-		
-		strRet = ""
-		
 		
 		strRet = strTxt
 		

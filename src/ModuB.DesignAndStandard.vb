@@ -17,8 +17,7 @@ Partial Module ModuB
 
         Data_Update_A_Sub = False
 
-        Dim vbVersion As Integer = 0
-        vbVersion = 26
+        Dim vbVersion As Integer = 26
 
         Dim strPath As String = ""
 
@@ -268,8 +267,7 @@ EXIT_SUB:
 
         Data_Update_B_Sub = False
 
-        Dim vbVersion As Integer = 0
-        vbVersion = 38
+        Dim vbVersion As Integer = 38
 
         Dim intFlg As Integer = 0
 

@@ -166,7 +166,6 @@ Partial Public Module ModuB
         Dim strldb As String = ""
         Dim t As Single = 0
 
-        ii = 0
         ' The last four characters are replaced, so "C:\data\est.mdb" becomes "C:\data\est.ldb". A
         ' path without a three-letter extension gives the wrong name.
         strldb = Left(strFullPath, Len(strFullPath) - 4) & ".ldb"

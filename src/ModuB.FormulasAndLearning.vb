@@ -262,10 +262,9 @@ Partial Public Module ModuB
     Public Function Data_Update_D_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String,
                                       ByRef M000 As Integer, ByRef M001 As Integer, ByVal A11B As String, ByVal A11C As String) As Boolean
         Dim Rtn As Boolean = False
-        Dim targetV As Integer = 0
         ' The stored version I000 is compared with this. Versions 62 to 68 are upgraded, below 62
         ' is refused, and 69 or more is left alone.
-        targetV = 69
+        Dim targetV As Integer = 69
         Dim cmt As String = ""
         Try
             If Len(A011) <= 0 OrElse FileExist(A011) = False Then

@@ -117,7 +117,6 @@ Partial Public Module ModuB
             End If
 
             ' ソリューション ====================================================================================
-            dmyX = ""
             ' SystemId must already be read from the two ini files, because it forms the registry
             ' key "CT" & SystemId; read any later and the lookup would use "CT" alone.
             dmyX = GetSetting("CT" & SystemId, "setup", "path", String.Empty)

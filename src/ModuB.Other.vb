@@ -83,10 +83,8 @@ Partial Public Module ModuB
     Public Function Data_Update_E_Sub(ByVal frm As Object, ByVal A011 As String, ByVal A012 As String, ByVal Key As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
         Dim result As Boolean = False
-        Dim now_v As Integer = 0
-
         ' Target version stamped into I000 once both upgrade steps succeed.
-        now_v = 291 'その他DB(73
+        Dim now_v As Integer = 291 'その他DB(73
 
         Dim backup_filename As String
 
@@ -156,7 +154,7 @@ Partial Public Module ModuB
                             End If
 
                             'バージョンをセット
-                            Call AddLog(0, M000, M001, A011, A012, "バージョン=" & CType(now_v, String), 0, "ctその他.mdb を更新しました。", "")
+                            Call AddLog(0, M000, M001, A011, A012, "バージョン=" & now_v, 0, "ctその他.mdb を更新しました。", "")
 
                             Call Edit_Recordset(4, 0, 0, "")
                             Recordset_Field_Value(4, "I000", False) = now_v

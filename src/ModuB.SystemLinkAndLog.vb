@@ -191,7 +191,6 @@ Partial Public Module ModuB
         Dim intVer As Integer
 
         Data_Update_S_Sub = False
-        intVer = 0
         intVer = 9
         Try
             ' An empty path or a missing file returns False and writes no log entry.
@@ -343,7 +342,6 @@ Proc_E1:
         Dim intVer As Integer
 
         Data_Update_L_Sub = False
-        intVer = 0
         intVer = 7
         Try
             ' An empty path or a missing file returns False and writes no log entry.
@@ -427,7 +425,7 @@ Proc_E1:
                     u64FreeBytesAvailable, _
                     u64TotalNumberOfBytes, _
                     u64TotalNumberOfFreeBytes)
-                If CLng(kk2) = 0& Then
+                If kk2 = 0 Then
                     Return 0
                 Else
                     ' This is the total free bytes on the share, not the bytes available to the
@@ -522,7 +520,7 @@ Proc_E1:
             End If
         Catch
             ' This always gives -1. Any folders created before the error are left in place.
-            Make_Directory = IIf(True, -1, 0)
+            Make_Directory = -1
         End Try
 
     End Function

@@ -121,7 +121,7 @@ Partial Module ModuB
 
 
                 If blnOptimization = True Then
-                    frm._Label_0.Text = "設計書 最適化中 " & Chr(13) & "しばらくお待ちください。"
+                    frm._Label_0.Text = "設計書 最適化中 " & vbCr & "しばらくお待ちください。"
                     frm._Label_0.Refresh()
 
                     If Dir$(Act_Path & "temp", vbDirectory) = "" Then
@@ -336,7 +336,7 @@ EXIT_SUB:
 
 
                 If intFlg = -1 Then
-                    frm._Label_0.Text = "標準 最適化中 " & Chr(13) & "しばらくお待ちください。"
+                    frm._Label_0.Text = "標準 最適化中 " & vbCr & "しばらくお待ちください。"
                     frm._Label_0.Refresh()
 
                     If Dir$(Act_Path & "temp", vbDirectory) = "" Then

@@ -164,9 +164,9 @@ Partial Module ModuB
 
                                 ' Longpath is reused here as a list, not a path. It holds the
                                 ' category label itself, then the A010 of every current 単価の種類 row,
-                                ' each ended by Chr(13). With two such rows holding X and Y it
-                                ' becomes "単価の種類" & Chr(13) & "X" & Chr(13) & "Y" & Chr(13).
-                                Longpath = "単価の種類" & Chr(13)
+                                ' each ended by vbCr. With two such rows holding X and Y it
+                                ' becomes "単価の種類" & vbCr & "X" & vbCr & "Y" & vbCr.
+                                Longpath = "単価の種類" & vbCr
                                 Seek_Recordset(2, ">", "単価の種類")
                                 If Recordset_NoMatch(2) = True Then
 
@@ -179,23 +179,23 @@ Partial Module ModuB
                                         If Recordset_Field_Value(2, "A000") <> "単価の種類" Then
                                             Exit Do
                                         End If
-                                        Longpath = Longpath & Convert.ToString(Recordset_Field_Value(2, "A010")) & Chr(13)
+                                        Longpath = Longpath & Convert.ToString(Recordset_Field_Value(2, "A010")) & vbCr
                                         Call MoveNext_Recordset(2)
                                     Loop
 
                                 End If
 
-                                ' Each pass takes the text up to the first Chr(13) and then drops
-                                ' it. The trailing Chr(13) on every entry is what lets the last
-                                ' entry be processed, and the loop ends once no Chr(13) is left.
+                                ' Each pass takes the text up to the first vbCr and then drops
+                                ' it. The trailing vbCr on every entry is what lets the last
+                                ' entry be processed, and the loop ends once no vbCr is left.
                                 ' The first entry is always 単価の種類 itself, so its own rows are
                                 ' removed as well.
-                                Do While InStr(1, Longpath, Chr(13)) > 0
+                                Do While InStr(1, Longpath, vbCr) > 0
 
                                     ' An empty A010 gives an empty entry here. Its walk then goes
                                     ' on only over rows whose A000 compares equal to an empty
                                     ' string.
-                                    Msg1 = Left(Longpath, InStr(1, Longpath, Chr(13)) - 1)
+                                    Msg1 = Left(Longpath, InStr(1, Longpath, vbCr) - 1)
 
                                     ' This pass removes every category the old T400 list named,
                                     ' including ones T400_0 no longer lists. The second pass below
@@ -212,13 +212,13 @@ Partial Module ModuB
                                         Loop
                                     End If
 
-                                    Longpath = Mid(Longpath, InStr(1, Longpath, Chr(13)) + 1)
+                                    Longpath = Mid(Longpath, InStr(1, Longpath, vbCr) + 1)
 
                                 Loop
 
                                 ' The list is rebuilt from T400_0, so the categories refilled
                                 ' below are the ones the reference names, not the ones T400 had.
-                                Longpath = "単価の種類" & Chr(13)
+                                Longpath = "単価の種類" & vbCr
                                 Seek_Recordset(3, ">", "単価の種類")
                                 If Recordset_NoMatch(3) = True Then
                                 Else
@@ -229,15 +229,15 @@ Partial Module ModuB
                                             Exit Do
                                         End If
 
-                                        Longpath = Longpath & Convert.ToString(Recordset_Field_Value(3, "A010")) & Chr(13)
+                                        Longpath = Longpath & Convert.ToString(Recordset_Field_Value(3, "A010")) & vbCr
                                         Call MoveNext_Recordset(3)
                                     Loop
 
                                 End If
 
-                                Do While InStr(1, Longpath, Chr(13)) > 0
+                                Do While InStr(1, Longpath, vbCr) > 0
 
-                                    Msg1 = Left(Longpath, InStr(1, Longpath, Chr(13)) - 1)
+                                    Msg1 = Left(Longpath, InStr(1, Longpath, vbCr) - 1)
 
                                     ' Deleting again before copying covers categories that T400_0
                                     ' names but the old list did not. A category already cleared
@@ -276,7 +276,7 @@ Partial Module ModuB
                                         Loop
                                     End If
 
-                                    Longpath = Mid(Longpath, InStr(1, Longpath, Chr(13)) + 1)
+                                    Longpath = Mid(Longpath, InStr(1, Longpath, vbCr) + 1)
 
                                 Loop
 

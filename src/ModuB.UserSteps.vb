@@ -66,10 +66,10 @@ Partial Public Module ModuB
 
                                         Dim newField As DAO.Field = CreateField(fld.Name + "W", fld.Type, fld.Size)
 
-                                        ' 10 and 12 are the DAO dbText and dbMemo types, the
-                                        ' only ones with an AllowZeroLength setting.
+                                        ' Only dbText and dbMemo fields have an AllowZeroLength
+                                        ' setting.
                                         Select Case fld.Type
-                                            Case 10, 12
+                                            Case DAO.DataTypeEnum.dbText, DAO.DataTypeEnum.dbMemo
                                                 newField.AllowZeroLength = fld.AllowZeroLength
                                         End Select
 
@@ -707,7 +707,7 @@ Partial Public Module ModuB
                                         Dim newField As DAO.Field = CreateField(fld.Name, fld.Type, fld.Size)
 
                                         Select Case fld.Type
-                                            Case 10, 12
+                                            Case DAO.DataTypeEnum.dbText, DAO.DataTypeEnum.dbMemo
                                                 newField.AllowZeroLength = fld.AllowZeroLength
                                         End Select
 

@@ -401,13 +401,13 @@ EXIT_SUB:
 
                 ' Only the T041 table is touched, and only when it exists in the design-document
                 ' database.
-                For Each t2Rs In Database_TableDefs(2)
-                    Select Case t2Rs.TABLE_NAME
+                For Each t2TableDef In Database_TableDefs(2)
+                    Select Case t2TableDef.TABLE_NAME
                         Case "T041"
 
                             'FieldsのE010(文字列（長いテキスト)を削除
 
-                            For Each t3Fields As DAO.Field In DaoAccess.TableDefs_Fields(3, t2Rs.TABLE_NAME)
+                            For Each t3Fields As DAO.Field In DaoAccess.TableDefs_Fields(3, t2TableDef.TABLE_NAME)
 
                                 Select Case t3Fields.Name
 
@@ -415,10 +415,10 @@ EXIT_SUB:
                                     ' T041 definition in CTV.mdb lists a field of that name.
                                     Case "E010"  '>=23で追加
 
-                                        For Each t2Fields As DAO.Field In DaoAccess.TableDefs_Fields(2, t2Rs.TABLE_NAME)
+                                        For Each t2Fields As DAO.Field In DaoAccess.TableDefs_Fields(2, t2TableDef.TABLE_NAME)
 
                                             If t2Fields.Name = t3Fields.Name Then
-                                                Delete_Fields(2, t2Rs.TABLE_NAME, t2Fields.Name)
+                                                Delete_Fields(2, t2TableDef.TABLE_NAME, t2Fields.Name)
                                             End If
 
                                         Next
@@ -434,9 +434,9 @@ EXIT_SUB:
                                 ' Its C041 and U041 tables are removed as part of the same step.
                                 OleDbConnections(4) = OpenDatabase(4, 0, LINK, False, False, ";PWD=<LINK_PASSWORD>;")
 
-                                For Each iLink In Database_TableDefs(4)
-                                    If iLink.TABLE_NAME = "C041" Or iLink.TABLE_NAME = "U041" Then
-                                        Delete_TableDef(4, iLink.TABLE_NAME)
+                                For Each objLinkTableDef In Database_TableDefs(4)
+                                    If objLinkTableDef.TABLE_NAME = "C041" Or objLinkTableDef.TABLE_NAME = "U041" Then
+                                        Delete_TableDef(4, objLinkTableDef.TABLE_NAME)
                                     End If
                                 Next
                                 Close_Database(4)

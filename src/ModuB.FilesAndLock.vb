@@ -7,7 +7,7 @@ Partial Public Module ModuB
     Public Function FileSystemObject(ByVal strMode As String, ByRef strFile1 As String, ByRef strFile2 As String) As Integer
         Dim IDX As Integer = 0
         Dim wfso As Object = Nothing
-        Dim wfolder As Object = Nothing
+        Dim wfile As Object = Nothing
         Try
             wfso = CreateObject("Scripting.FileSystemObject")
             Select Case strMode
@@ -24,17 +24,17 @@ Partial Public Module ModuB
                 Case "MoveFile"
                     wfso.MoveFile(strFile1, strFile2)
                 Case "Name"
-                    wfolder = wfso.GetFile(strFile1)
-                    strFile2 = Convert.ToString(wfolder.Name)
+                    wfile = wfso.GetFile(strFile1)
+                    strFile2 = Convert.ToString(wfile.Name)
                 Case "ParentFolder"
-                    wfolder = wfso.GetFile(strFile1)
-                    strFile2 = Convert.ToString(wfolder.ParentFolder)
+                    wfile = wfso.GetFile(strFile1)
+                    strFile2 = Convert.ToString(wfile.ParentFolder)
                 Case "Path"
-                    wfolder = wfso.GetFile(strFile1)
+                    wfile = wfso.GetFile(strFile1)
                     ' Path mode overwrites the caller's strFile1 with the parent folder, so the
                     ' input path is lost after the call.
-                    strFile1 = Convert.ToString(wfolder.ParentFolder)
-                    strFile2 = Convert.ToString(wfolder.Name)
+                    strFile1 = Convert.ToString(wfile.ParentFolder)
+                    strFile2 = Convert.ToString(wfile.Name)
                 ' An unknown mode does no file work and returns 0.
                 Case Else
                     Program_Check("予期しない select 文です。[ctvmodu.bas] 51 (filesystemobject) strmode = " & strMode)

@@ -15,7 +15,7 @@ Partial Module ModuB
     ''' rolls back rows that earlier steps already wrote.
     ''' </summary>
     Public Function Data_Update_D_Sub1(frm As Object, A011 As String, A012 As String, Key As String, ByRef M000 As Integer, ByRef M001 As Integer, A11B As String, A11C As String) As Boolean
-        Dim D_Update_D_Sub1 As Boolean = False
+        Dim result As Boolean = False
         Dim dbName As String = ""
         Dim Table_Name As String = ""
         Dim L000 As Integer = 0
@@ -1820,7 +1820,7 @@ Label_D_Update_D_Sub1_e0:
                 AddLog(0, M000, M001, A011, A012, "更新=69", 0, "ct学習.mdb T330 を更新しました。", "")
             End If
             ' Reached only when no step threw. Every other path returns the initial False.
-            D_Update_D_Sub1 = True
+            result = True
 
         Catch ex As Exception
             Close_Recordset(2) : Close_Recordset(3) : Close_Database(3)
@@ -1830,7 +1830,7 @@ Label_D_Update_D_Sub1_e0:
             M000 = -1
 
         End Try
-        Return D_Update_D_Sub1
+        Return result
     End Function
 
 End Module

@@ -421,11 +421,11 @@ Proc_E1:
                 ' root.
                 strRoot = System.IO.Path.GetPathRoot(strDriveRoot)
                 If Not strRoot.EndsWith("\") Then strRoot &= "\"
-                Dim kk2 = GetDiskFreeSpaceEx(strRoot, _
+                Dim intRet = GetDiskFreeSpaceEx(strRoot, _
                     u64FreeBytesAvailable, _
                     u64TotalNumberOfBytes, _
                     u64TotalNumberOfFreeBytes)
-                If kk2 = 0 Then
+                If intRet = 0 Then
                     Return 0
                 Else
                     ' This is the total free bytes on the share, not the bytes available to the

@@ -205,12 +205,12 @@ Partial Module ModuB
                             'リンクテーブルからT281を削除
                             If Len(LINK) Then
                                 OleDbConnections(4) = OpenDatabase(4, 0, LINK, False, False, ";PWD=<LINK_PASSWORD>;")
-                                For Each tsDefa As Models.dbTableDef In Database_TableDefs(4)
-                                    If tsDefa.TABLE_NAME = "C281" Or tsDefa.TABLE_NAME = "U281" Then
-                                        Delete_TableDef(4, tsDefa.TABLE_NAME)
+                                For Each objLinkTableDef As Models.dbTableDef In Database_TableDefs(4)
+                                    If objLinkTableDef.TABLE_NAME = "C281" Or objLinkTableDef.TABLE_NAME = "U281" Then
+                                        Delete_TableDef(4, objLinkTableDef.TABLE_NAME)
 
                                     End If
-                                Next tsDefa
+                                Next objLinkTableDef
                                 Call Close_Database(4)
                                 OleDbConnections(4) = Nothing
                             End If

@@ -559,7 +559,7 @@ Partial Module ModuB
 		
 		Dim strBdr As String
 		Dim strPth As String
-		Dim strFnm As String
+		Dim strA000 As String
 		
 		Dim strBsh As String
 		Dim strNam As String
@@ -568,7 +568,7 @@ Partial Module ModuB
 		
 		strBdr = ""
 		strPth = ""
-		strFnm = ""
+		strA000 = ""
 		
 		strBsh = ""
 		strNam = ""
@@ -588,11 +588,11 @@ Partial Module ModuB
 			MoveFirst_Recordset(1)
 			Do While Recordset_EOF(1) = False
 				
-				strFnm = Recordset_Field_Value(1, "A000", False)
+				strA000 = Recordset_Field_Value(1, "A000", False)
 				
 				
 				' Only rows whose A000 is "T000" are processed, in Key00 order.
-				If strFnm = "T000" Then
+				If strA000 = "T000" Then
 					
 					' With strKub = "data", the path comes from strDat and the name from strKey,
 					' defaulting to "設計書". Otherwise A011 and A012 of the current row are used.
@@ -612,7 +612,7 @@ Partial Module ModuB
 							
 						End If
 						
-						strNam = strFnm
+						strNam = strA000
 						
 					Else
 						

@@ -193,8 +193,8 @@ Partial Public Module ModuB
     Public Sub Data_Update_D(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer)
         Dim strSeekKey As String = ""       'シーク
         Dim strPath As String = ""          'オープンするパスとﾌｧｲﾙ名
-        Dim strA002 As String = ""          '集計'計上
-        Dim strJ018 As String = ""          'ﾌｧｲﾙ名
+        Dim strA000 As String = ""          '集計'計上
+        Dim strA011 As String = ""          'ﾌｧｲﾙ名
         Dim strA012 As String = ""          '切取元収録期間
         Dim strA11B As String = ""          'ﾓﾆﾀｰF
         Dim strA11C As String = ""          'ﾁｪｯｸF
@@ -212,32 +212,32 @@ Partial Public Module ModuB
             If Not MoveFirst_Recordset(1) Then
                 Do Until Recordset_EOF(1)
                     '集計'計上
-                    strA002 = Recordset_Field_Value(1, "A000", False)
-                    If strA002 = "T154" Then
+                    strA000 = Recordset_Field_Value(1, "A000", False)
+                    If strA000 = "T154" Then
                         '仮払'計上
                         strA11B = SNull(1, "A011")
-                    ElseIf strA002 = "T254" Then
+                    ElseIf strA000 = "T254" Then
                         '仮払'計上
                         strA11C = SNull(1, "A011")
-                    ElseIf strA002 = "T330" Then
+                    ElseIf strA000 = "T330" Then
                         '学習の更新
                         If strKub = "datd" Then
                             'ファイル名指定あり
-                            strJ018 = strDat
+                            strA011 = strDat
                             If Len(strKey) <> 0 Then
                                 strSeekKey = strKey
                             Else
                                 strSeekKey = "学習"
                             End If
                             'ｶﾚﾝﾄのF16にはT330の計上とする
-                            strA012 = strA002
-                            Data_Update_D_Sub(frm, strJ018, strA012, strSeekKey, M000, M001, strA11B, strA11C)
+                            strA012 = strA000
+                            Data_Update_D_Sub(frm, strA011, strA012, strSeekKey, M000, M001, strA11B, strA11C)
                         Else
                             '全て
-                            strJ018 = SNull(1, "A011")
+                            strA011 = SNull(1, "A011")
                             strSeekKey = "学習"
                             strA012 = SNull(1, "A012")
-                            Data_Update_D_Sub(frm, strJ018, strA012, strSeekKey, M000, M001, strA11B, strA11C)
+                            Data_Update_D_Sub(frm, strA011, strA012, strSeekKey, M000, M001, strA11B, strA11C)
                         End If
                     End If
                     MoveNext_Recordset(1)
@@ -252,7 +252,7 @@ Partial Public Module ModuB
             OleDbConnections(1) = Nothing
         Catch ex As Exception
             Close_Recordset(1) : Close_Database(1)
-            AddLog(0, M000, M001, strJ018, strA012, "", 1, "", ex.Message & ex.StackTrace)
+            AddLog(0, M000, M001, strA011, strA012, "", 1, "", ex.Message & ex.StackTrace)
         End Try
     End Sub
 
@@ -265,7 +265,7 @@ Partial Public Module ModuB
         ' The stored version I000 is compared with this. Versions 62 to 68 are upgraded, below 62
         ' is refused, and 69 or more is left alone.
         Dim targetV As Integer = 69
-        Dim cmt As String = ""
+        Dim backup_filename As String = ""
         Try
             If Len(A011) <= 0 OrElse FileExist(A011) = False Then
                 Return Rtn
@@ -292,14 +292,14 @@ Partial Public Module ModuB
                     'バックアップの取得
                     If Command() = "U" Then
                         'コマンドラインに /U ※普通はない。
-                        cmt = A011
-                        Backup(frm, M000, M001, cmt, 0, String.Empty)
+                        backup_filename = A011
+                        Backup(frm, M000, M001, backup_filename, 0, String.Empty)
                     ElseIf Left(Command(), 1) <> "M" Then
                         Beep()
                         MessageBox.Show("学習ﾃﾞｰﾀをﾊﾞｰｼﾞｮﾝｱｯﾌﾟする前にﾊﾞｯｸｱｯﾌﾟを必ずしてください。", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         '更新処理
-                        cmt = A011
-                        Backup(frm, M000, M001, cmt, -1, String.Empty)
+                        backup_filename = A011
+                        Backup(frm, M000, M001, backup_filename, -1, String.Empty)
                         Beep()
                         MessageBox.Show("学習ﾃﾞｰﾀのﾊﾞｯｸｱｯﾌﾟが完了しました。", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If

@@ -264,13 +264,13 @@ Proc_E1:
                              ByRef M000 As Integer, ByRef M001 As Integer)
 
         Dim strType As String
-        Dim strKey As String
+        Dim strA000 As String
         Dim strDatx As String
         Dim A012 As String
         Dim strPath As String
 
         strType = ""
-        strKey = ""
+        strA000 = ""
         strDatx = ""
         strPath = ""
         A012 = ""
@@ -285,8 +285,8 @@ Proc_E1:
 
             If MoveFirst_Recordset(1) = False Then
                 Do While Recordset_EOF(1) = False
-                    strKey = Recordset_Field_Value(1, "A000")
-                    If strKey = "\LINK" Then
+                    strA000 = Recordset_Field_Value(1, "A000")
+                    If strA000 = "\LINK" Then
                         ' In "link" mode each matching row sends the same strDat file, so that
                         ' file is processed once for every \LINK row.
                         If strKub = "link" Then
@@ -294,7 +294,7 @@ Proc_E1:
                             strDatx = strDat
                             ' "作業" is the key sought in the data table of each ctlink.mdb.
                             strType = "作業"
-                            A012 = strKey
+                            A012 = strA000
                         Else
                             ' 全てのctlink.mdbの更新
                             strDatx = SNull(1, "A011")

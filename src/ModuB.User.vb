@@ -126,7 +126,7 @@ Partial Module ModuB
 
         Data_Update_C_Sub1 = False
         Dim tmp As String = ""
-        Dim strKey As String = ""
+        Dim strField As String = ""
         Dim intPage As Integer = 0
 
         Try
@@ -191,10 +191,10 @@ Partial Module ModuB
 
                             If MoveFirst_Recordset(2) = False Then
                                 Do Until Recordset_EOF(2)
-                                    strKey = "M020"
-                                    Call Data_Update_Cal(3, 2, strKey, "階層形式表示ﾚﾍﾞﾙ", "階層形式印刷ﾚﾍﾞﾙ")
-                                    strKey = "M021"
-                                    Call Data_Update_Cal(3, 2, strKey, "階層形式表示ﾚﾍﾞﾙ", "階層形式印刷ﾚﾍﾞﾙ")
+                                    strField = "M020"
+                                    Call Data_Update_Cal(3, 2, strField, "階層形式表示ﾚﾍﾞﾙ", "階層形式印刷ﾚﾍﾞﾙ")
+                                    strField = "M021"
+                                    Call Data_Update_Cal(3, 2, strField, "階層形式表示ﾚﾍﾞﾙ", "階層形式印刷ﾚﾍﾞﾙ")
 
                                     MoveNext_Recordset(2)
                                 Loop

@@ -26,8 +26,8 @@ Partial Module ModuB
         Dim L001 As Integer = 0
         Dim s2 As String = ""
 
-        Dim dtBegin As String = ""
-        Dim dtEnd As String = ""
+        Dim strSetting As String = ""
+        Dim strInitial As String = ""
         Dim ln As Integer = 0
         Dim j As Integer = 0
         Dim aa As Integer = 0
@@ -1738,18 +1738,18 @@ Label_D_Update_D_Sub1_e0:
                             Table_Name = "パラメータセンタ設定"
                             Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             If Not Recordset_NoMatch(2, False) Then
-                                dtBegin = SNull(2, "M010")
+                                strSetting = SNull(2, "M010")
                                 ' Under Option Strict Off, a non-zero Len counts as True. An empty
                                 ' level-2 value therefore skips the prompt.
-                                If Len(dtBegin) Then
-                                    dtEnd = ""
+                                If Len(strSetting) Then
+                                    strInitial = ""
                                     ' The fallback value comes from level 1, else level 0, else
                                     ' stays "". The loop changes L000, which is why the code below
                                     ' sets it back to 2.
                                     For L000 = 1 To 0 Step -1
                                         Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                         If Not Recordset_NoMatch(2, False) Then
-                                            dtEnd = SNull(2, "M010")
+                                            strInitial = SNull(2, "M010")
                                             Exit For
                                         End If
                                     Next
@@ -1759,13 +1759,13 @@ Label_D_Update_D_Sub1_e0:
                                     Hash_txt.Add("モード", "パラメータセンタ設定学習初期化")
                                     Hash_txt.Add("ProMode", ProMode)
                                     Hash_txt.Add("ProKubu", ProcessDivision)
-                                    Hash_txt.Add("パラメータセンタ設定", dtBegin)
-                                    Hash_txt.Add("初期値", dtEnd)
+                                    Hash_txt.Add("パラメータセンタ設定", strSetting)
+                                    Hash_txt.Add("初期値", strInitial)
                                     taiKohosei = gh2Sekisan_Kihon.Show_Kihon(Hash_txt)
                                     ' A True result without a "設定値" entry counts as no change.
                                     If taiKohosei = True Then
                                         If Hash_txt.ContainsKey("設定値") = True Then
-                                            dtBegin = Hash_txt("設定値")
+                                            strSetting = Hash_txt("設定値")
                                         Else
                                             taiKohosei = False
                                         End If
@@ -1778,7 +1778,7 @@ Label_D_Update_D_Sub1_e0:
                                     Seek_Recordset(2, "=", L000, A001, I000, Table_Name, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                                     If Not Recordset_NoMatch(2, False) Then
                                         Edit_Recordset(2, 0, 0, "")
-                                        Recordset_Field_Value(2, "M010", False) = dtBegin
+                                        Recordset_Field_Value(2, "M010", False) = strSetting
                                         Update_Recordset(2, 0, 0, "")
                                     End If
                                 End If

@@ -13,18 +13,18 @@ Partial Public Module ModuB
 
         Dim mdlname As String = ""
         Dim str3 As String = ""
-        Dim wksari As String = ""
+        Dim strEntry As String = ""
         Dim L000 As Integer = 0
         Dim i3 As Integer = 0
         Dim strIdxTBLName As String = ""
         Dim strTBLName As String = ""
         Dim str1 As String = ""
-        Dim wksari2 As String = ""
-        Dim yobi2_Val As String = ""
-        Dim w_UP As String = ""
-        Dim w_A000 As String = ""
-        Dim UwkKey00 As String = ""
-        Dim wkS04_Key00_4_M As Integer = 0
+        Dim strDeletedKeys As String = ""
+        Dim strNewKey As String = ""
+        Dim strKeyMap As String = ""
+        Dim strA004List As String = ""
+        Dim strKeyPrefix As String = ""
+        Dim intMapPos As Integer = 0
 
         Try
 
@@ -331,13 +331,13 @@ Partial Public Module ModuB
 
                         Do Until Recordset_EOF(3)
 
-                            ' w_A000 collects the A004 of every CTV.mdb T284 row with a
-                            ' non-null A000, each ending in vbCr. yobi2_Val ends up holding
+                            ' strA004List collects the A004 of every CTV.mdb T284 row with a
+                            ' non-null A000, each ending in vbCr. strNewKey ends up holding
                             ' the first three characters of the last such A000, and every new
                             ' key below uses that single prefix.
                             If IsDBNull(Recordset_Field_Value(3, "A000", False)) = False Then
-                                yobi2_Val = Left(Recordset_Field_Value(3, "A000", False), 3)
-                                w_A000 = w_A000 + Convert.ToString(Recordset_Field_Value(3, "A004", False)) + vbCr
+                                strNewKey = Left(Recordset_Field_Value(3, "A000", False), 3)
+                                strA004List = strA004List + Convert.ToString(Recordset_Field_Value(3, "A004", False)) + vbCr
                             End If
 
                             MoveNext_Recordset(3)
@@ -371,38 +371,38 @@ Partial Public Module ModuB
                                         Case Else
                                             Recordset_Index(2, 0) = "Key00"
 
-                                            UwkKey00 = yobi2_Val
+                                            strKeyPrefix = strNewKey
                                             ' New keys are built as the prefix, a 20-digit
                                             ' counter and "0000". The starting value for prefix
                                             ' "XYZ" is "XYZ" & "00000000000000000001" & "0000".
-                                            yobi2_Val = UwkKey00 & StrDup(19, "0") & "10000"
+                                            strNewKey = strKeyPrefix & StrDup(19, "0") & "10000"
                                             ' Seeking "<=" on the prefix plus twenty 9s lands on
                                             ' the highest existing key with that prefix. If no
                                             ' key has the prefix, it lands on an earlier key,
                                             ' which the prefix check below rejects, and the
                                             ' counter then starts at 1.
-                                            Seek_Recordset(2, "<=", L000, UwkKey00 & StrDup(20, "9"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                            Seek_Recordset(2, "<=", L000, strKeyPrefix & StrDup(20, "9"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
                                             If Recordset_NoMatch(2, False) = False Then
-                                                If Left(Recordset_Field_Value(2, "A000", False), 3) = UwkKey00 Then
+                                                If Left(Recordset_Field_Value(2, "A000", False), 3) = strKeyPrefix Then
                                                     ' CDec holds the 20-digit counter exactly, which
                                                     ' Long cannot. For example, an existing
                                                     ' "XYZ00000000000000000007" & "0000" makes the next
                                                     ' key "XYZ00000000000000000008" & "0000", re-padded
                                                     ' to 20 digits by the format.
-                                                    yobi2_Val = UwkKey00 & (CDec(Mid(Recordset_Field_Value(2, "A000", False), 4, 20)) + CDec(1)).ToString(StrDup(20, "0")) & "0000"
+                                                    strNewKey = strKeyPrefix & (CDec(Mid(Recordset_Field_Value(2, "A000", False), 4, 20)) + CDec(1)).ToString(StrDup(20, "0")) & "0000"
                                                 End If
                                             End If
 
                                             ' T282 への更新
                                             L000 = 0
-                                            str1 = w_A000
-                                            ' Every entry in w_A000 ends with vbCr, so the loop
+                                            str1 = strA004List
+                                            ' Every entry in strA004List ends with vbCr, so the loop
                                             ' visits each A004 once and stops when only the
                                             ' empty remainder is left.
                                             Do While InStr(1, str1, vbCr, vbBinaryCompare) > 0
 
-                                                wksari = Left(str1, InStr(1, str1, vbCr, vbBinaryCompare) - 1)
+                                                strEntry = Left(str1, InStr(1, str1, vbCr, vbBinaryCompare) - 1)
                                                 str1 = Mid(str1, InStr(1, str1, vbCr, vbBinaryCompare) + 1)
 
                                                 ' Key01 finds rows by L000 and A004. The delete loop
@@ -411,11 +411,11 @@ Partial Public Module ModuB
                                                 ' together.
                                                 Recordset_Index(2, 0) = "Key01"
 
-                                                Seek_Recordset(2, ">", L000, wksari, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                                Seek_Recordset(2, ">", L000, strEntry, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
                                                 If Recordset_NoMatch(2, False) = False Then
                                                     Do Until Recordset_EOF(2)
-                                                        If Recordset_Field_Value(2, "L000", False) = L000 And Recordset_Field_Value(2, "A004", False) = wksari Then
+                                                        If Recordset_Field_Value(2, "L000", False) = L000 And Recordset_Field_Value(2, "A004", False) = strEntry Then
                                                         Else
                                                             Exit Do
                                                         End If
@@ -423,7 +423,7 @@ Partial Public Module ModuB
                                                         ' The A000 of every deleted T284 row is kept, each
                                                         ' ending in vbCr, so that the T282 rows under those
                                                         ' keys can be removed afterwards.
-                                                        wksari2 = wksari2 + Convert.ToString(Recordset_Field_Value(2, "A000", False)) + vbCr
+                                                        strDeletedKeys = strDeletedKeys + Convert.ToString(Recordset_Field_Value(2, "A000", False)) + vbCr
                                                         frm._Label_1.Text = Convert.ToString(Recordset_Field_Value(2, "A004", False)) & " 削除中"
                                                         frm._Label_1.Refresh()
 
@@ -435,12 +435,12 @@ Partial Public Module ModuB
                                                 End If
 
                                                 Recordset_Index(3, 0) = "Key01"
-                                                Seek_Recordset(3, ">", L000, wksari, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                                Seek_Recordset(3, ">", L000, strEntry, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
                                                 If Recordset_NoMatch(3, False) = False Then
                                                     ' Only the first CTV.mdb row for each L000 and A004
                                                     ' pair is copied.
-                                                    If Recordset_Field_Value(3, "L000", False) = L000 And Recordset_Field_Value(3, "A004", False) = wksari Then
+                                                    If Recordset_Field_Value(3, "L000", False) = L000 And Recordset_Field_Value(3, "A004", False) = strEntry Then
 
                                                         frm._Label_1.Text = Convert.ToString(Recordset_Field_Value(3, "A004", False)) & " 更新中"
                                                         frm._Label_1.Refresh()
@@ -450,14 +450,14 @@ Partial Public Module ModuB
                                                             Recordset_Field_Value(2, fld.Name, False) = Recordset_Field_Value(3, fld.Name, False)
                                                         Next
                                                         ' The copied A000 is recorded before the next
-                                                        ' statement overwrites it. w_UP holds "old=new"
+                                                        ' statement overwrites it. strKeyMap holds "old=new"
                                                         ' entries ending in vbCr, and the T282 pass uses
                                                         ' them to renumber.
-                                                        w_UP = w_UP & Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=" & yobi2_Val & vbCr
-                                                        Recordset_Field_Value(2, "A000", False) = yobi2_Val
+                                                        strKeyMap = strKeyMap & Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=" & strNewKey & vbCr
+                                                        Recordset_Field_Value(2, "A000", False) = strNewKey
                                                         ' The counter advances after each copy, so every
                                                         ' copied row gets a distinct key.
-                                                        yobi2_Val = UwkKey00 & (CDec(Mid(yobi2_Val, 4, 20)) + CDec(1)).ToString(StrDup(20, "0")) & "0000"
+                                                        strNewKey = strKeyPrefix & (CDec(Mid(strNewKey, 4, 20)) + CDec(1)).ToString(StrDup(20, "0")) & "0000"
 
                                                         Call Update_Recordset(2, 0, 0, "")
                                                     End If
@@ -497,21 +497,21 @@ Partial Public Module ModuB
                                             L000 = 0
 
                                             ' This deletes the user's T282 rows whose A000 is
-                                            ' one of the removed T284 keys collected in wksari2.
-                                            str1 = wksari2
+                                            ' one of the removed T284 keys collected in strDeletedKeys.
+                                            str1 = strDeletedKeys
                                             Do While InStr(1, str1, vbCr, vbBinaryCompare) > 0
 
-                                                wksari = Left(str1, InStr(1, str1, vbCr, vbBinaryCompare) - 1)
+                                                strEntry = Left(str1, InStr(1, str1, vbCr, vbBinaryCompare) - 1)
                                                 str1 = Mid(str1, InStr(1, str1, vbCr, vbBinaryCompare) + 1)
 
                                                 Recordset_Index(2, 0) = "Key00"
 
-                                                Seek_Recordset(2, ">", L000, wksari, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                                Seek_Recordset(2, ">", L000, strEntry, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
                                                 If Recordset_NoMatch(2, False) = False Then
                                                     Do Until Recordset_EOF(2)
 
-                                                        If Recordset_Field_Value(2, "L000", False) = L000 And Recordset_Field_Value(2, "A000", False) = wksari Then
+                                                        If Recordset_Field_Value(2, "L000", False) = L000 And Recordset_Field_Value(2, "A000", False) = strEntry Then
                                                         Else
                                                             Exit Do
                                                         End If
@@ -526,21 +526,21 @@ Partial Public Module ModuB
 
                                             Loop
 
-                                            wksari = ""
+                                            strEntry = ""
                                             Recordset_Index(3, 0) = "Key00"
 
-                                            ' UwkKey00 is set only in the T284 pass above.
+                                            ' strKeyPrefix is set only in the T284 pass above.
                                             ' Seeking ">" on L000 0 and the three-character
                                             ' prefix lands on the first key that starts with it,
                                             ' because the bare prefix sorts before every longer
                                             ' key beginning with it. Copying stops at the first
                                             ' row whose L000 or prefix differs.
-                                            Seek_Recordset(3, ">", L000, UwkKey00, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+                                            Seek_Recordset(3, ">", L000, strKeyPrefix, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
                                             If Recordset_NoMatch(3, False) = False Then
                                                 Do Until Recordset_EOF(3)
 
-                                                    If Recordset_Field_Value(3, "L000", False) = L000 And Left(Recordset_Field_Value(3, "A000", False), 3) = UwkKey00 Then
+                                                    If Recordset_Field_Value(3, "L000", False) = L000 And Left(Recordset_Field_Value(3, "A000", False), 3) = strKeyPrefix Then
                                                     Else
                                                         Exit Do
                                                     End If
@@ -553,16 +553,16 @@ Partial Public Module ModuB
                                                         Recordset_Field_Value(2, fld.Name, False) = Recordset_Field_Value(3, fld.Name, False)
                                                     Next
 
-                                                    ' This looks up "old=" in w_UP and takes the text up
+                                                    ' This looks up "old=" in strKeyMap and takes the text up
                                                     ' to the next vbCr as the new key. For example, with
-                                                    ' w_UP = "K1=N1" & vbCr & "K2=N2" & vbCr, an A000 of
+                                                    ' strKeyMap = "K1=N1" & vbCr & "K2=N2" & vbCr, an A000 of
                                                     ' "K2" becomes "N2". A row whose A000 has no entry
                                                     ' keeps the value it had in CTV.mdb.
-                                                    wkS04_Key00_4_M = InStr(1, w_UP, Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=", vbBinaryCompare)
-                                                    If wkS04_Key00_4_M > 0 Then
+                                                    intMapPos = InStr(1, strKeyMap, Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=", vbBinaryCompare)
+                                                    If intMapPos > 0 Then
 
-                                                        yobi2_Val = Mid(w_UP, wkS04_Key00_4_M + Len(Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "="), (InStr(wkS04_Key00_4_M, w_UP, vbCr, vbBinaryCompare)) - (wkS04_Key00_4_M + Len(Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=")))
-                                                        Recordset_Field_Value(2, "A000", False) = yobi2_Val
+                                                        strNewKey = Mid(strKeyMap, intMapPos + Len(Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "="), (InStr(intMapPos, strKeyMap, vbCr, vbBinaryCompare)) - (intMapPos + Len(Convert.ToString(Recordset_Field_Value(2, "A000", False)) & "=")))
+                                                        Recordset_Field_Value(2, "A000", False) = strNewKey
                                                     End If
                                                     Call Update_Recordset(2, 0, 0, "")
 

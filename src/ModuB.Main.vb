@@ -8,7 +8,7 @@ Partial Public Module ModuB
     Public Sub Main(args As String())
         ' Declared as Object so ProgressBar and _Label_0 are resolved at run time; a misspelt
         ' member fails only when that line executes.
-        Dim form_name As Object = Nothing
+        Dim frm As Object = Nothing
         Dim dmyNameal As Boolean, dmyjiAll As Boolean
         ' dmyVerMDB is set only on a "U" run and otherwise stays 0.
         Dim i_err As Integer, intLogNo As Integer, dmyVerMDB As Integer
@@ -222,16 +222,16 @@ Partial Public Module ModuB
                         MdwName = Fname
 
                         Cursor.Current = Cursors.WaitCursor
-                        form_name = UpgradeForm.DefInstance
-                        form_name.Show()
-                        form_name.ProgressBar.Visible = True
+                        frm = UpgradeForm.DefInstance
+                        frm.Show()
+                        frm.ProgressBar.Visible = True
                         ' The full run reaches exactly 10: two ticks here, one per stage for seven
                         ' stages, and the final tick before the form closes. A WinForms
                         ' ProgressBar throws when Value exceeds Maximum, so any added stage must
                         ' raise Maximum too.
-                        form_name.ProgressBar.Maximum = 10
-                        form_name.ProgressBar.Value += 1
-                        form_name.ProgressBar.Value += 1
+                        frm.ProgressBar.Maximum = 10
+                        frm.ProgressBar.Value += 1
+                        frm.ProgressBar.Value += 1
 
                         ' システム ====================================================================================================
                         Fname = Act_Path & "CTS.MDB"
@@ -398,7 +398,7 @@ Partial Public Module ModuB
                                     ' Each listed file can add one tick, so Maximum grows by the
                                     ' file count. For a single .mdb dmyI2 stays 0, which leaves
                                     ' Maximum at 10.
-                                    form_name.ProgressBar.Maximum = 10 + dmyI2
+                                    frm.ProgressBar.Maximum = 10 + dmyI2
                                     ' str1 is a queue of file names ended by vbCr. Each pass takes
                                     ' the head and drops it at the bottom of the loop, and the
                                     ' loop ends when no vbCr remains.
@@ -595,26 +595,26 @@ Partial Public Module ModuB
                                         OleDbConnections(2) = Nothing
                                         If Len(strKey) > 0 Then
                                             Select Case strKub
-                                                Case "data" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                    form_name._Label_0.Text = "設計書 メンテナンス中 "
-                                                    form_name._Label_0.Refresh()
-                                                    Data_Update_A_Sub(form_name, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB)
-                                                Case "datb" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                    form_name._Label_0.Text = "標準 メンテナンス中 "
-                                                    form_name._Label_0.Refresh()
-                                                    Data_Update_B_Sub(form_name, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB)
-                                                Case "datc" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                    form_name._Label_0.Text = "ユーザー メンテナンス中 "
-                                                    form_name._Label_0.Refresh()
-                                                    Data_Update_C_Sub(form_name, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB, "")
-                                                Case "datd" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                    form_name._Label_0.Text = "学習 メンテナンス中 "
-                                                    form_name._Label_0.Refresh()
-                                                    Data_Update_D_Sub(form_name, str2 & strDat, "", strKey, intLogNo, dmyVerMDB, "", "")
-                                                Case "date" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                    form_name._Label_0.Text = "その他 メンテナンス中 "
-                                                    form_name._Label_0.Refresh()
-                                                    Data_Update_E_Sub(form_name, str2 & strDat, "", strKey, intLogNo, dmyVerMDB)
+                                                Case "data" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                    frm._Label_0.Text = "設計書 メンテナンス中 "
+                                                    frm._Label_0.Refresh()
+                                                    Data_Update_A_Sub(frm, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB)
+                                                Case "datb" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                    frm._Label_0.Text = "標準 メンテナンス中 "
+                                                    frm._Label_0.Refresh()
+                                                    Data_Update_B_Sub(frm, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB)
+                                                Case "datc" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                    frm._Label_0.Text = "ユーザー メンテナンス中 "
+                                                    frm._Label_0.Refresh()
+                                                    Data_Update_C_Sub(frm, str2 & strDat, "", strKey, "", intLogNo, dmyVerMDB, "")
+                                                Case "datd" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                    frm._Label_0.Text = "学習 メンテナンス中 "
+                                                    frm._Label_0.Refresh()
+                                                    Data_Update_D_Sub(frm, str2 & strDat, "", strKey, intLogNo, dmyVerMDB, "", "")
+                                                Case "date" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                    frm._Label_0.Text = "その他 メンテナンス中 "
+                                                    frm._Label_0.Refresh()
+                                                    Data_Update_E_Sub(frm, str2 & strDat, "", strKey, intLogNo, dmyVerMDB)
                                                 Case "ksob", "sonb"
                                                 Case "ksoc", "sonc"
                                                 Case Else
@@ -639,75 +639,75 @@ Partial Public Module ModuB
                                     If Len(str1) <> 0 Then
                                         intUserVerUp = 1
                                         Select Case strKub
-                                            Case "sys" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "システム メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_S(form_name, intLogNo, dmyVerMDB)
-                                            Case "link" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "作業 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_L(form_name, intLogNo, dmyVerMDB)
-                                            Case "data" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "設計書 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_A(form_name, intLogNo, dmyVerMDB)
-                                            Case "datb" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "標準 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_B_Sub(form_name, strDat, "", strKey, "", intLogNo, dmyVerMDB)
-                                            Case "datc" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "ユーザー メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_C_Sub(form_name, strDat, "", strKey, "", intLogNo, dmyVerMDB, "")
-                                            Case "datd" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "学習 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_D_Sub(form_name, strDat, "", strKey, intLogNo, dmyVerMDB, "", "")
-                                            Case "date" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "その他 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_E_Sub(form_name, strDat, "", strKey, intLogNo, dmyVerMDB)
+                                            Case "sys" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "システム メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_S(frm, intLogNo, dmyVerMDB)
+                                            Case "link" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "作業 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_L(frm, intLogNo, dmyVerMDB)
+                                            Case "data" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "設計書 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_A(frm, intLogNo, dmyVerMDB)
+                                            Case "datb" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "標準 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_B_Sub(frm, strDat, "", strKey, "", intLogNo, dmyVerMDB)
+                                            Case "datc" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "ユーザー メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_C_Sub(frm, strDat, "", strKey, "", intLogNo, dmyVerMDB, "")
+                                            Case "datd" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "学習 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_D_Sub(frm, strDat, "", strKey, intLogNo, dmyVerMDB, "", "")
+                                            Case "date" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "その他 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_E_Sub(frm, strDat, "", strKey, intLogNo, dmyVerMDB)
                                             Case Else
                                                 Program_Check("予期しない select 文です。[ctvmodu.bas] 4 (main) strkub = " & strKub)
                                         End Select
                                     Else
                                         Select Case strKub
-                                            Case "sys" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "システム メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_S(form_name, intLogNo, dmyVerMDB)
-                                            Case "link" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "作業 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_L(form_name, intLogNo, dmyVerMDB)
-                                            Case "data" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "設計書 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_A(form_name, intLogNo, dmyVerMDB)
-                                            Case "datb" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "標準 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_B(form_name, intLogNo, dmyVerMDB, False)
+                                            Case "sys" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "システム メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_S(frm, intLogNo, dmyVerMDB)
+                                            Case "link" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "作業 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_L(frm, intLogNo, dmyVerMDB)
+                                            Case "data" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "設計書 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_A(frm, intLogNo, dmyVerMDB)
+                                            Case "datb" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "標準 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_B(frm, intLogNo, dmyVerMDB, False)
                                             Case "ksob", "sonb"
-                                            Case "datc" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "ユーザー メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_C(form_name, intLogNo, dmyVerMDB)
+                                            Case "datc" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "ユーザー メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_C(frm, intLogNo, dmyVerMDB)
                                             Case "ksoc", "sonc"
-                                            Case "datd" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "学習 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_D(form_name, intLogNo, dmyVerMDB)
-                                            Case "date" : form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                                form_name._Label_0.Text = "その他 メンテナンス中 "
-                                                form_name._Label_0.Refresh()
-                                                Data_Update_E(form_name, intLogNo, dmyVerMDB)
+                                            Case "datd" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "学習 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_D(frm, intLogNo, dmyVerMDB)
+                                            Case "date" : frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                                frm._Label_0.Text = "その他 メンテナンス中 "
+                                                frm._Label_0.Refresh()
+                                                Data_Update_E(frm, intLogNo, dmyVerMDB)
                                             Case Else
                                                 Program_Check("予期しない select 文です。[ctvmodu.bas] 5 (main) strkub = " & strKub)
                                         End Select
                                     End If
-                                    form_name._Label_0.Text = ""
-                                    form_name._Label_0.Refresh()
+                                    frm._Label_0.Text = ""
+                                    frm._Label_0.Refresh()
                                     ' intLogNo is passed to every update routine, and -1
                                     ' afterwards is read as failure. Mode "S" only reports
                                     ' success, "K" stays silent, and any other letter, including
@@ -728,51 +728,51 @@ Partial Public Module ModuB
                                     ' C, D, E, and B runs twice, first with False and then with
                                     ' True.
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "システム メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_S(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "システム メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_S(frm, intLogNo, dmyVerMDB)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "作業 メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_L(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "作業 メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_L(frm, intLogNo, dmyVerMDB)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "設計書 メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_A(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "設計書 メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_A(frm, intLogNo, dmyVerMDB)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "標準 メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_B(form_name, intLogNo, dmyVerMDB, False)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "標準 メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_B(frm, intLogNo, dmyVerMDB, False)
                                         ' 2021/03/23 追加 課金予測対応
-                                        Data_Update_B(form_name, intLogNo, dmyVerMDB, True)
+                                        Data_Update_B(frm, intLogNo, dmyVerMDB, True)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "ユーザー メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_C(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "ユーザー メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_C(frm, intLogNo, dmyVerMDB)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "学習 メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_D(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "学習 メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_D(frm, intLogNo, dmyVerMDB)
                                     End If
                                     If intLogNo <> -1 Then
-                                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                                        form_name._Label_0.Text = "その他 メンテナンス中 "
-                                        form_name._Label_0.Refresh()
-                                        Data_Update_E(form_name, intLogNo, dmyVerMDB)
+                                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                                        frm._Label_0.Text = "その他 メンテナンス中 "
+                                        frm._Label_0.Refresh()
+                                        Data_Update_E(frm, intLogNo, dmyVerMDB)
                                     End If
-                                    form_name._Label_0.Text = ""
-                                    form_name._Label_0.Refresh()
+                                    frm._Label_0.Text = ""
+                                    frm._Label_0.Refresh()
                                     ' A "U" run shows no result message and no restart question,
                                     ' so i_err stays -1 and nothing is started afterwards.
                                     If (Command() <> "U") Then
@@ -804,9 +804,9 @@ Partial Public Module ModuB
                             Beep()
                             MessageBox.Show(Fname & " がありません。メンテナンスの確認してください。", "確認", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                         End If
-                        form_name.ProgressBar.Value = form_name.ProgressBar.Value + 1
-                        form_name.ProgressBar.Visible = (False)
-                        form_name.Close() : form_name = Nothing
+                        frm.ProgressBar.Value = frm.ProgressBar.Value + 1
+                        frm.ProgressBar.Visible = (False)
+                        frm.Close() : frm = Nothing
                         Cursor.Current = Cursors.Default
                     Else
                         Beep()

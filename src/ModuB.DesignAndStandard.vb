@@ -168,10 +168,10 @@ EXIT_SUB:
     Public Sub Data_Update_B(ByVal frm As Object, ByRef M000 As Integer, ByRef M001 As Integer, Optional ByVal blnHyo2 As Boolean = False)
         Dim strGlobalDb As String = ""
 
-        Dim stringA012 As String = ""
+        Dim stringKey As String = ""
         Dim stringA011 As String = ""
-        Dim stringA0 As String = ""
-        Dim str設計書 As String = ""
+        Dim stringA000 As String = ""
+        Dim stringA012 As String = ""
         Dim strLINK As String = ""
         Dim strFolder As String = ""
         Dim strFile As String = ""
@@ -195,9 +195,9 @@ EXIT_SUB:
                 End If
                 Do Until Recordset_EOF(1)
 
-                    stringA0 = Recordset_Field_Value(1, "A000", False)
+                    stringA000 = Recordset_Field_Value(1, "A000", False)
                     ' Rows with any other A000 value are skipped.
-                    If stringA0 = "T154" Then
+                    If stringA000 = "T154" Then
                         ' A "datb" start uses the file and key given at launch. The key defaults
                         ' to 基本_標準 when none was given.
                         If strKub = "datb" Then
@@ -205,15 +205,15 @@ EXIT_SUB:
                             stringA011 = strDat
 
                             If Len(strKey) <> 0 Then
-                                stringA012 = strKey
+                                stringKey = strKey
                             Else
-                                stringA012 = "基本_標準"
+                                stringKey = "基本_標準"
                             End If
-                            str設計書 = stringA0
+                            stringA012 = stringA000
                         Else
                             stringA011 = SNull(1, "A011")
-                            stringA012 = "基本_標準"
-                            str設計書 = SNull(1, "A012")
+                            stringKey = "基本_標準"
+                            stringA012 = SNull(1, "A012")
                         End If
 
                         ' Targets the sibling "2" file instead. For example, folder C:\d with file
@@ -233,7 +233,7 @@ EXIT_SUB:
                             End If
 
                         End If
-                        Data_Update_B_Sub(frm, stringA011, str設計書, stringA012, strLINK, M000, M001)
+                        Data_Update_B_Sub(frm, stringA011, stringA012, stringKey, strLINK, M000, M001)
 
                     End If
 
@@ -251,7 +251,7 @@ EXIT_SUB:
 
         Catch ex As Exception
             Close_Recordset(1) : Close_Database(1)
-            AddLog(0, M000, M001, stringA011, str設計書, "", 1, "", ex.Message)
+            AddLog(0, M000, M001, stringA011, stringA012, "", 1, "", ex.Message)
         End Try
 
     End Sub

@@ -365,12 +365,12 @@ Partial Public Module ModuB
 
         ' Walks every S000 row in CTsys.mdb and runs Data_Update_C_Sub once for each T254 row.
         ' Rows of other kinds are skipped.
-        Dim DEFDATf As String = ""
+        Dim strLINK As String = ""
         Dim SYSDB As String = ""
         Dim sKey As String = ""
         Dim sDtKub As String = ""
-        Dim sKey1 As String = ""
-        Dim sKey2 As String = ""
+        Dim sA011 As String = ""
+        Dim sA012 As String = ""
         Dim T154 As String = ""
 
         Try
@@ -383,9 +383,9 @@ Partial Public Module ModuB
 
                 If Len(strKub) <> 0 Then
                 Else
-                    ' DEFDATf is read from the first S000 row only, and only when strKub is empty.
+                    ' strLINK is read from the first S000 row only, and only when strKub is empty.
                     ' In any other mode it stays empty.
-                    DEFDATf = SNull(1, "A011")
+                    strLINK = SNull(1, "A011")
                 End If
 
                 Do While Recordset_EOF(1) = False
@@ -398,25 +398,25 @@ Partial Public Module ModuB
                         Case "T254"
 
                             ' In "datc" mode the keys come from the module fields strDat and
-                            ' strKey, with 基本_ﾕｰｻﾞｰ when strKey is empty, and sKey2 is the literal
+                            ' strKey, with 基本_ﾕｰｻﾞｰ when strKey is empty, and sA012 is the literal
                             ' "T254". Otherwise they come from the current row's A011 and A012.
                             If strKub = "datc" Then
 
-                                sKey1 = strDat
+                                sA011 = strDat
                                 If Len(strKey) <> 0 Then
                                     sKey = strKey
                                 Else
                                     sKey = "基本_ﾕｰｻﾞｰ"
 
                                 End If
-                                sKey2 = sDtKub
+                                sA012 = sDtKub
                             Else
-                                sKey1 = SNull(1, "A011")
+                                sA011 = SNull(1, "A011")
                                 sKey = "基本_ﾕｰｻﾞｰ"
-                                sKey2 = SNull(1, "A012")
+                                sA012 = SNull(1, "A012")
                             End If
 
-                            Data_Update_C_Sub(frm, sKey1, sKey2, sKey, DEFDATf, M000, M001, T154)
+                            Data_Update_C_Sub(frm, sA011, sA012, sKey, strLINK, M000, M001, T154)
 
                         Case Else
                     End Select
@@ -434,7 +434,7 @@ Partial Public Module ModuB
             Close_Recordset(1) : Close_Database(1)
             ' The log uses the keys of the last T254 row handled. An error before the first T254
             ' row logs empty keys.
-            AddLog(0, M000, M001, sKey1, sKey2, "", 1, "", ex.Message)
+            AddLog(0, M000, M001, sA011, sA012, "", 1, "", ex.Message)
         End Try
     End Sub
 

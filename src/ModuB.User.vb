@@ -170,7 +170,7 @@ Partial Module ModuB
                                 Do Until Recordset_EOF(3)
                                     Call AddNew_Recordset(2, 0, 0, "")
                                     ' Values are copied by field name, so the user T276 must have
-                                    ' every column the template T281 has.
+                                    ' every column the template T276 has.
                                     For Each fld As DAO.Field In DaoAccess.Recordset_Fields2(3)
                                         Recordset_Field_Value(2, fld.Name, False) = Recordset_Field_Value(3, fld.Name, False)
                                     Next

@@ -519,7 +519,7 @@ Proc_E1:
 
             End If
         Catch
-            ' This always gives -1. Any folders created before the error are left in place.
+            ' Any folders created before the error are left in place.
             Make_Directory = -1
         End Try
 

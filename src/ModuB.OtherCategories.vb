@@ -12,7 +12,7 @@ Partial Module ModuB
 	Public Function Data_Update_E_Sub1(ByVal frm As Object, ByVal A011 As String, ByRef A012 As String, ByVal Key As String, ByRef M000 As Integer, ByRef M001 As Integer) As Boolean
 
 		Dim i As Integer
-		Dim fn_return_value As Boolean
+		Dim result As Boolean
 		Dim Newpath As String
 		Dim Longpath As String
 		Dim SQL_Text As String
@@ -20,7 +20,7 @@ Partial Module ModuB
 		Dim Msg2 As String
 		Dim Msg3 As String
 
-        fn_return_value = False
+        result = False
 
         Newpath = ""
         Longpath = ""
@@ -2244,7 +2244,7 @@ Partial Module ModuB
 
             ' Reached only when every gated stage finished without an exception, and also when no
             ' stage ran at all.
-            fn_return_value = True
+            result = True
 
         Catch ex As Exception
             Call Close_Recordset(2) : Call Close_Recordset(3) : Call Close_Database(3)
@@ -2256,7 +2256,7 @@ Partial Module ModuB
         End Try
 
         ' False means some stage threw. The log entry written in the Catch holds the detail.
-        Return fn_return_value
+        Return result
 
     End Function
 End Module
